@@ -1,6 +1,6 @@
 Option Explicit On
 
-Imports System.Windows.Forms.SystemColors
+Imports System.Drawing.SystemColors
 
 Friend Class Modulo_GDI
     ''' <summary>

@@ -38,6 +38,7 @@ Module StringExtensions
     ''' </summary>
     ''' <param name="Texto">Cadena original</param>
     ''' <remarks>No solo sustituye las tildes sino que las sustituye por la letra sin acento en MAYÚSCULA</remarks>
+    <System.Runtime.CompilerServices.Extension>
     Friend Function ToUpperSinTilde(ByVal Texto As String) As String
 
         ' Upper-casing first lets the five replacements below also cover lower-case accented

@@ -151,25 +151,25 @@ Public Class Mantenimiento
         Return MantenimientoAccess.fnc_CopiaModelosImpresion(Ubicacion, ModelosSobrantes, NombreAplicacion)
     End Function
 
-    Public Shared Function ExisteCodigo(Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo) As Object
+    Public Shared Function ExisteCodigo(Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo As Object) As Object
         Return ExisteCodigo(Tabla, Ubicacion, NomCampo, ValCampo, "", 0, "", 0, "", 0, "", 0, "", 0)
     End Function
 
-    Public Shared Function ExisteCodigo(ByVal Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo, ByVal NomCampo2 As String, ByVal ValCampo2) As Object
+    Public Shared Function ExisteCodigo(ByVal Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo As Object, ByVal NomCampo2 As String, ByVal ValCampo2 As Object) As Object
         Return ExisteCodigo(Tabla, Ubicacion, NomCampo, ValCampo, NomCampo2, ValCampo2, "", 0, "", 0, "", 0, "", 0)
     End Function
 
-    Public Shared Function ExisteCodigo(ByVal Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo, ByVal NomCampo2 As String, ByVal ValCampo2, ByVal NomCampo3 As String, ByVal ValCampo3) As Object
+    Public Shared Function ExisteCodigo(ByVal Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo As Object, ByVal NomCampo2 As String, ByVal ValCampo2 As Object, ByVal NomCampo3 As String, ByVal ValCampo3 As Object) As Object
         Return ExisteCodigo(Tabla, Ubicacion, NomCampo, ValCampo, NomCampo2, ValCampo2, NomCampo3, ValCampo3, "", 0, "", 0, "", 0)
     End Function
 
-    Public Shared Function ExisteCodigo(ByVal Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo, ByVal NomCampo2 As String, ByVal ValCampo2,
-                                         ByVal NomCampo3 As String, ByVal ValCampo3, ByVal NomCampo4 As String, ByVal ValCampo4) As Object
+    Public Shared Function ExisteCodigo(ByVal Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo As Object, ByVal NomCampo2 As String, ByVal ValCampo2 As Object,
+                                         ByVal NomCampo3 As String, ByVal ValCampo3 As Object, ByVal NomCampo4 As String, ByVal ValCampo4 As Object) As Object
         Return ExisteCodigo(Tabla, Ubicacion, NomCampo, ValCampo, NomCampo2, ValCampo2, NomCampo3, ValCampo3, NomCampo4, ValCampo4, "", 0, "", 0)
     End Function
 
-    Public Shared Function ExisteCodigo(ByVal Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo, ByVal NomCampo2 As String, ByVal ValCampo2,
-                                                        ByVal NomCampo3 As String, ByVal ValCampo3, ByVal NomCampo4 As String, ByVal ValCampo4, ByVal NomCampo5 As String, ByVal ValCampo5) As Object
+    Public Shared Function ExisteCodigo(ByVal Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo As Object, ByVal NomCampo2 As String, ByVal ValCampo2 As Object,
+                                                        ByVal NomCampo3 As String, ByVal ValCampo3 As Object, ByVal NomCampo4 As String, ByVal ValCampo4 As Object, ByVal NomCampo5 As String, ByVal ValCampo5 As Object) As Object
         Return ExisteCodigo(Tabla, Ubicacion, NomCampo, ValCampo, NomCampo2, ValCampo2, NomCampo3, ValCampo3, NomCampo4, ValCampo4, NomCampo5, ValCampo5, "", 0)
     End Function
 
@@ -180,8 +180,8 @@ Public Class Mantenimiento
     ''' <param name="Ubicacion">Ubicación de la tabla</param>
     ''' <param name="NomCampo">Nombre del campo</param>
     ''' <param name="ValCampo">Valor del campo</param>
-    Public Shared Function ExisteCodigo(ByVal Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo, ByVal NomCampo2 As String, ByVal ValCampo2,
-                                         ByVal NomCampo3 As String, ByVal ValCampo3, ByVal NomCampo4 As String, ByVal ValCampo4, ByVal NomCampo5 As String, ByVal ValCampo5, ByVal NomCampo6 As String, ByVal ValCampo6) As Object
+    Public Shared Function ExisteCodigo(ByVal Tabla As String, ByVal Ubicacion As String, ByVal NomCampo As String, ByVal ValCampo As Object, ByVal NomCampo2 As String, ByVal ValCampo2 As Object,
+                                         ByVal NomCampo3 As String, ByVal ValCampo3 As Object, ByVal NomCampo4 As String, ByVal ValCampo4 As Object, ByVal NomCampo5 As String, ByVal ValCampo5 As Object, ByVal NomCampo6 As String, ByVal ValCampo6 As Object) As Object
         If VariablesGenerales.Sesion.Online Then
             Return MantenimientoSQLServer.ExisteCodigo(Tabla, Ubicacion, NomCampo, ValCampo, NomCampo2, ValCampo2, NomCampo3, ValCampo3, NomCampo4, ValCampo4, NomCampo5, ValCampo5, NomCampo6, ValCampo6)
         Else

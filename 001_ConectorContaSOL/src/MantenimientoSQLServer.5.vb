@@ -274,7 +274,7 @@ Partial Public Class MantenimientoSQLServer
                                 ' raises an error that ends in the general Catch.
                                 SQLUPD = SQLUPD & "[" & Columna.ColumnName & "] = " & fnc_LiteralNumericoSQL(DirectCast(INV, Collection).Item(Columna.ColumnName), Columna.DataType) & " AND "
                             Case "System.DateTime"
-                                SQLUPD = SQLUPD & "[" & Columna.ColumnName & "] = " & FormatoSQL(CDate(DirectCast(INV, Collection).Item(Columna.ColumnName)), True) & " AND "
+                                SQLUPD = SQLUPD & "[" & Columna.ColumnName & "] = " & StringExtensions.FormatoSQL(CDate(DirectCast(INV, Collection).Item(Columna.ColumnName)), True) & " AND "
                             Case Else
                                 ' Text keys have single quotes doubled. Appending "" turns Nothing
                                 ' into an empty string.

@@ -333,9 +333,9 @@ Partial Public Class MantenimientoSQLServer
                 "F_CFG",
                 Tabla,
                 Ubicacion,
-                ,
-                ,
-                ,
+                Nothing,
+                Nothing,
+                Nothing,
                 fnc_ObtenerClaves("F_CFG", Ubicacion)
             )
         Catch ex As InvalidOperationException

@@ -5,7 +5,7 @@ Imports System.IO
 ''' values are the keys callers receive, so an existing member must keep its number and a new one
 ''' needs a value not used yet.
 ''' </summary>
-Module ModuleClienteEspecial
+Public Module ModuleClienteEspecial
     ''' <summary>
     ''' Constantes para los diferentes clientes
     ''' </summary>

@@ -59,7 +59,7 @@ Partial Public Module Rutinas
     Public Function fnc_ExisteOrigenDeDatos(ByVal Origen As String) As Boolean
 
         If Sesion.Online Then
-            Return fnc_ExisteBaseDatos(Origen, "", False, 1)
+            Return MantenimientoSQLServer.fnc_ExisteBaseDatos(Origen, "", False, 1)
         Else
             Return IO.File.Exists(Origen)
         End If
@@ -117,7 +117,7 @@ Partial Public Module Rutinas
 
     End Function
 
-    Public Sub prc_PosicionaFormulario(ByVal ControlFoco As Windows.Forms.Control, ByRef Formu As Form, Optional Posicion As ePosicionFormulario = ePosicionFormulario.DebajoAlineadoIzquierda, Optional EspacioLibre As Integer = 8)
+    Public Sub prc_PosicionaFormulario(ByVal ControlFoco As Windows.Forms.Control, ByRef Formu As Windows.Forms.Form, Optional Posicion As ePosicionFormulario = ePosicionFormulario.DebajoAlineadoIzquierda, Optional EspacioLibre As Integer = 8)
 
         ' Any error while positioning falls back to centring the form.
         On Error GoTo PonEnCentro
@@ -341,12 +341,12 @@ PonEnCentro:
             ' Moves forward one day at a time until the day of the month equals one of the payment
             ' days. A zeroed day never matches, because Day returns 1 to 31. A day such as 31 that
             ' a month lacks carries the date into the next month that has it.
-            While Not (Day(prc_AdaptaDiasDePago) = Dia1) And Not (Day(prc_AdaptaDiasDePago) = Dia2) And Not (Day(prc_AdaptaDiasDePago) = Dia3)
+            While Not (DateAndTime.Day(prc_AdaptaDiasDePago) = Dia1) And Not (DateAndTime.Day(prc_AdaptaDiasDePago) = Dia2) And Not (DateAndTime.Day(prc_AdaptaDiasDePago) = Dia3)
                 prc_AdaptaDiasDePago = DateAdd("D", 1, prc_AdaptaDiasDePago)
                 ' When 30 is a payment day and the date reaches 28 or 29 February, the search
                 ' stops there if that is the last day of February. For example, 10 February 2023
                 ' with day 30 returns 28 February 2023.
-                If (Dia1 = 30 Or Dia2 = 30 Or Dia3 = 30) And ((Day(prc_AdaptaDiasDePago) = 28 And Month(prc_AdaptaDiasDePago) = 2) Or (Day(prc_AdaptaDiasDePago) = 29 And Month(prc_AdaptaDiasDePago) = 2)) Then
+                If (Dia1 = 30 Or Dia2 = 30 Or Dia3 = 30) And ((DateAndTime.Day(prc_AdaptaDiasDePago) = 28 And Month(prc_AdaptaDiasDePago) = 2) Or (DateAndTime.Day(prc_AdaptaDiasDePago) = 29 And Month(prc_AdaptaDiasDePago) = 2)) Then
                     If Not (Month(DateAdd("D", 1, prc_AdaptaDiasDePago)) = 2) Then Exit Function
                 End If
             End While
@@ -365,11 +365,11 @@ PonEnCentro:
 
         If Dia1 > 31 Then Dia1 = 0
         If Dia1 > 0 Then
-            While Not (Day(prc_AdaptaDiaDePago) = Dia1)
+            While Not (DateAndTime.Day(prc_AdaptaDiaDePago) = Dia1)
                 prc_AdaptaDiaDePago = DateAdd("D", 1, prc_AdaptaDiaDePago)
                 ' Same February rule as the three-day version. With day 30, a date in February
                 ' stops on the last day of February.
-                If Dia1 = 30 And ((Day(prc_AdaptaDiaDePago) = 28 And Month(prc_AdaptaDiaDePago) = 2) Or (Day(prc_AdaptaDiaDePago) = 29 And Month(prc_AdaptaDiaDePago) = 2)) Then
+                If Dia1 = 30 And ((DateAndTime.Day(prc_AdaptaDiaDePago) = 28 And Month(prc_AdaptaDiaDePago) = 2) Or (DateAndTime.Day(prc_AdaptaDiaDePago) = 29 And Month(prc_AdaptaDiaDePago) = 2)) Then
                     If Not (Month(DateAdd("D", 1, prc_AdaptaDiaDePago)) = 2) Then Exit Function
                 End If
             End While

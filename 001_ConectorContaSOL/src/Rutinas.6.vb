@@ -227,7 +227,7 @@ MsgCargaOpenOffice:
     ''' <param name="Modelo">Código de modelo de actualización</param>
     ''' <param name="Periodo">Código de periodicidad de actualización</param>
     ''' <param name="Formu">Formulario sobre el que actualizar sus datos</param>
-    Public Sub prc_AbrirCalendarioFiscal(ByVal Modelo As String, ByVal Periodo As String, ByVal Formu As Form)
+    Public Sub prc_AbrirCalendarioFiscal(ByVal Modelo As String, ByVal Periodo As String, ByVal Formu As Windows.Forms.Form)
         Dim Laux1 As New Collection
         Dim Laux2 As New Collection
         Dim Laux3 As New Collection

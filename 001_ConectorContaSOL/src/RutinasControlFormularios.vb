@@ -830,7 +830,7 @@ Public Module RutinasControlFormularios
                 Else
                     fec1 = "01/02/" & AnyoActual
                     ' Day 0 of March is the last day of February: 28, or 29 in a leap year.
-                    fec2 = Day(DateSerial(CInt(AnyoActual), 3, 0)) & "/02/" & AnyoActual
+                    fec2 = DateAndTime.Day(DateSerial(CInt(AnyoActual), 3, 0)) & "/02/" & AnyoActual
                 End If
             Case 7
                 If Meses Then

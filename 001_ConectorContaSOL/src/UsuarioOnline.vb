@@ -306,7 +306,7 @@ Public Class Clase_UsuarioalnoMexOnline
 
                         prc_EnProceso("Estamos configurando tu nube WELTEVAN 360, esto puede tardar unos minutos...", eOrigenVentanaProceso.ComprobarBBDDOnlineSelUsu, Nothing)
 
-                        V_ActivarLOG = True
+                        MantenimientoSQLServer.V_ActivarLOG = True
 
                         Dim xResultado As Boolean
 

@@ -67,6 +67,8 @@ Public Module VariablesGenerales
     Public Sesion As New Clase_Sesion
 
     Public v_Programando As Boolean = False
+    ''' <summary>Test runs: Mantenimiento and MantenimientoAccess print the SQL they send.</summary>
+    Public v_PruebaDalmero As Boolean = False
 
     ''' <summary>
     ''' Diseño Definido para Imprimir Tickets

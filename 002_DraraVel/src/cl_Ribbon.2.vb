@@ -86,8 +86,8 @@ Partial Public Class cl_Ribbon
             ' When the parent ID is missing from the collection, the containers left by earlier
             ' options stay current.
             If Opc.IDPadre <> 0 Then
-                If F_IDAux.Contains(Opc.IDPadre.ToString) Then
-                    Opc_Padre = F_IDAux.Item(Opc.IDPadre.ToString)
+                If F_ID.Contains(Opc.IDPadre.ToString) Then
+                    Opc_Padre = F_ID.Item(Opc.IDPadre.ToString)
                     ' Numeric names are looked up with an "s" prefix added.
                     If IsNumeric(Opc_Padre.Nombre) Then
                         NombreControlPadre = "s" & Opc_Padre.Nombre

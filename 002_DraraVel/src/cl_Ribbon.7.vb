@@ -139,7 +139,7 @@ Partial Public Class cl_Ribbon
 
         Miop = F_IDAux(Clave)
         With Tab
-            .Color = (.Color = Miop.Color)
+            .Color = Miop.Color
             ' Names that are numeric get an "s" prefix, as described at the top of the class. Tag
             ' keeps the original Clave, so lookups go by Tag and not by Name.
             If IsNumeric(Miop.Nombre) = True Then
@@ -434,11 +434,6 @@ Partial Public Class cl_Ribbon
 
     Private Sub prc_OpcionConsulta(Opcion As OpcionesMenu, TextoBusqueda As String)
         RaiseEvent Ribbon_Consulta(Opcion, TextoBusqueda)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Dispose(True)
-        GC.SuppressFinalize(Me)
     End Sub
 
 End Class

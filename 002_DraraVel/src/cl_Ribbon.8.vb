@@ -440,10 +440,7 @@ Partial Public Class cl_Ribbon
         End Set
     End Property
 
-    ''' <summary>
-    ''' Visibility can be read by name but set only by ID.
-    ''' </summary>
-    Public ReadOnly Property Visible(ByVal Nombre As String) As Boolean
+    Public Property Visible(ByVal Nombre As String) As Boolean
         Get
 
             If Nombre = "" Then Return False
@@ -459,6 +456,21 @@ Partial Public Class cl_Ribbon
             End Try
 
         End Get
+		Set(ByVal value As Boolean)
+			If Nombre <> "" Then
+				Try
+					' The option is looked up by name first, so a name not in ListaID does
+					' nothing.
+					If (From id In ListaID Where id.Nombre = Nombre).Count > 0 Then
+						' The property is set late-bound through Object, so this line compiles
+						' only with Option Strict Off. A failure is ignored.
+						CType(MiOpcion(Nombre).Objeto, Object).visible = value
+					End If
+				Catch ex As Exception
+					' SI HA DADO ERROR PASO AL SIGUIENTE
+				End Try
+			End If
+		End Set
     End Property
 
 #End Region

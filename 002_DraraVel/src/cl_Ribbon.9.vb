@@ -14,23 +14,6 @@ Partial Public Class cl_Ribbon
 #End Region
 
 #Region "Visible"
-	WriteOnly Property Visible(ByVal Nombre As String) As Boolean
-		Set(ByVal value As Boolean)
-			If Nombre <> "" Then
-				Try
-					' The option is looked up by name first, so a name not in ListaID does
-					' nothing.
-					If (From id In ListaID Where id.Nombre = Nombre).Count > 0 Then
-						' The property is set late-bound through Object, so this line compiles
-						' only with Option Strict Off. A failure is ignored.
-						CType(MiOpcion(Nombre).Objeto, Object).visible = value
-					End If
-				Catch ex As Exception
-					' SI HA DADO ERROR PASO AL SIGUIENTE
-				End Try
-			End If
-		End Set
-	End Property
     WriteOnly Property VisibleSeparador(ByVal ID As Integer) As Boolean
         Set(ByVal value As Boolean)
             ' An ID of 0 is ignored.

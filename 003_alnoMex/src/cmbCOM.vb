@@ -102,6 +102,10 @@ Public Class cmbCOM
         timFOC.Interval = 200
         AddHandler timFOC.Tick, AddressOf Me.timFOCO
 
+        timCAR = New Timer
+
+        ' Entero by default, so Valores can be assigned before Tipo.
+        Tipo = TiposCombo.Entero
 
         _FlatStyle = Windows.Forms.FlatStyle.Flat
         Me.FlatStyle = Windows.Forms.FlatStyle.Flat
@@ -135,12 +139,12 @@ Public Class cmbCOM
     ''' <summary>
     ''' Valor predeterminado de la propiedad FocoConEnter
     ''' </summary>
-    Private m_def_FocoConEnter As Boolean
+    Private m_def_FocoConEnter As Boolean = True
 
     ''' <summary>
     ''' Si el valor de esta propiedad es TRUE, al pulsar la tecla Entrar el foco pasa al siguiente control activo del formulario.
     ''' </summary>
-    Dim m_FocoConEnter As Boolean
+    Dim m_FocoConEnter As Boolean = m_def_FocoConEnter
 #End Region
 
 #Region " Carga inicial "
@@ -162,7 +166,12 @@ Public Class cmbCOM
     Dim m_DrawModeAntes As DrawMode
     Dim m_Label As Windows.Forms.Label
 
-    Dim vFactorPantalla As SizeF
+    Dim vFactorPantalla As SizeF = New SizeF(1, 1)
+    Protected Overrides Sub ScaleControl(ByVal factor As SizeF, ByVal specified As BoundsSpecified)
+        ' As in ComboItems: the form's scaling factor, 1,1 until the form scales.
+        vFactorPantalla = factor
+        MyBase.ScaleControl(factor, specified)
+    End Sub
 
 #Region "conservamos el estilo clasico y Boton para dropdown del combo"
     Dim m_DropDownClasico As Boolean

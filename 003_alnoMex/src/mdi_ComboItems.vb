@@ -72,6 +72,22 @@ Public Class ComboItems
 
 #Region "INIT"
 
+    Public Sub New()
+        InitializeComponent()
+
+        mf = New FiltroMensaje
+        mTimer = New Timer
+        mBotones = New List(Of Object)
+        mTiempoDentro = New Stopwatch
+        mTiempoPasado = New Stopwatch
+
+        ' Same border as the combo (Modulo_GDI), also used as the hover fill of a row.
+        ColorBorde = Modulo_GDI.ColorBorde
+        ColorFondo = Modulo_GDI.ColorBorde
+        BrochaBorde = New SolidBrush(ColorBorde)
+        PenBorde = New Pen(BrochaBorde, 1)
+    End Sub
+
     <System.Diagnostics.DebuggerNonUserCode()> _
     Protected Overrides Sub OnBackColorChanged(ByVal e As EventArgs)
         MyBase.OnBackColorChanged(e)

@@ -198,6 +198,11 @@ Public Class txtCUE
 
 #End Region
 
+    Public Sub New()
+        InitializeComponent()
+        AutoSize = False
+    End Sub
+
     ''' <summary>
     ''' The placeholder label is a child of the text box. It sits inside a scaled margin and stays
     ''' hidden until prc_MuestraDescripcion shows it.
@@ -308,11 +313,11 @@ Public Class txtCUE
             m_DigAgr1 = Value
         End Set
     End Property
-    Private m_def_DigAgr1 As Int32
-    Private m_DigAgr1 As Int32
+    Private m_def_DigAgr1 As Int32 = 7
+    Private m_DigAgr1 As Int32 = m_def_DigAgr1
 
-    Private m_def_Formateo As String
-    Private m_Formateo As String
+    Private m_def_Formateo As String = "001110000"
+    Private m_Formateo As String = m_def_Formateo
 
     Private m_Valor As String
     Private CambiandoValor As Boolean
@@ -417,8 +422,8 @@ Public Class txtCUE
     End Property
     Private m_Texto As String
     Private MantenerTexto As Boolean
-    Private m_def_ForzAgrup As Boolean
-    Private m_ForzAgrup As Boolean
+    Private m_def_ForzAgrup As Boolean = True
+    Private m_ForzAgrup As Boolean = m_def_ForzAgrup
 
 
     <System.ComponentModel.Description("Formato de la cuenta"), _
@@ -554,7 +559,7 @@ Public Class txtCUE
 
     End Sub
 
-    Private m_def_FocoConEnter As Boolean
+    Private m_def_FocoConEnter As Boolean = True
     <System.ComponentModel.Description("Al pulsar enter, el foco pasará al siguiente control activo del formulario"), _
     System.ComponentModel.Category("Apariencia"), _
     System.ComponentModel.DefaultValue(True)> _
@@ -567,7 +572,7 @@ Public Class txtCUE
         End Set
     End Property
 
-    Private m_FocoConEnter As Boolean
+    Private m_FocoConEnter As Boolean = m_def_FocoConEnter
 
     Private PosicionCursor As Int32
     Private V_Saliendo As Boolean
@@ -1082,7 +1087,12 @@ Public Class txtCUE
             Me.BorderStyle = Windows.Forms.BorderStyle.FixedSingle
         End If
     End Sub
-    Private vFactorPantalla As System.Drawing.SizeF
+    Private vFactorPantalla As System.Drawing.SizeF = New SizeF(1, 1)
+    Protected Overrides Sub ScaleControl(ByVal factor As SizeF, ByVal specified As BoundsSpecified)
+        ' As in ComboItems: the form's scaling factor, 1,1 until the form scales.
+        vFactorPantalla = factor
+        MyBase.ScaleControl(factor, specified)
+    End Sub
 
     Friend Sub prc_EliminaSuscripciones()
     End Sub

@@ -19,15 +19,15 @@ Partial Public Class txtTEX
     Private m_def_Descripcion As String
     Private m_Descripcion As String
     Private NoEsCaracterValido As Boolean
-    Private m_def_FocoConEnter As Boolean
-    Private m_FocoConEnter As Boolean
+    Private m_def_FocoConEnter As Boolean = True
+    Private m_FocoConEnter As Boolean = m_def_FocoConEnter
     Private PosicionCursor As Integer
     Private V_Saliendo As Boolean                'Para controlar que el LostFocus no se active muchas veces al salir del control
     Private CambiandoValor As Boolean
     Private Foco As Boolean                     'Para controlar que estamos en el foco
     Private m_Label As Label
     Private WithEvents lblDES As Label
-    Private VFactorPantalla As SizeF
+    Private VFactorPantalla As SizeF = New SizeF(1, 1)
     ''' <summary>
     ''' False until prc_WndProc(True), so the paint and hover borders in WndProc are off by default.
     ''' </summary>
@@ -73,6 +73,11 @@ Partial Public Class txtTEX
         End Set
     End Property
 #End Region
+
+    Public Sub New()
+        InitializeComponent()
+        AutoSize = False
+    End Sub
 
     '============================== OPCIONES DE FORMATO ===========================================================
     '--------------------------------------------------------------------------------------------------------------
@@ -490,6 +495,11 @@ Partial Public Class txtTEX
 
 #End Region
 
+    Protected Overrides Sub ScaleControl(ByVal factor As SizeF, ByVal specified As BoundsSpecified)
+        ' As in ComboItems: the form's scaling factor, 1,1 until the form scales.
+        VFactorPantalla = factor
+        MyBase.ScaleControl(factor, specified)
+    End Sub
     'SIZECHANGED---------------------------------------------------------------------------------
     '--------------------------------------------------------------------------------------------
     Protected Overrides Sub OnSizeChanged(ByVal e As System.EventArgs)

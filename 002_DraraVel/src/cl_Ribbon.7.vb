@@ -394,12 +394,12 @@ Partial Public Class cl_Ribbon
             Exit Sub
         End If
 
-        ' Clicks are ignored while the owning tab is hidden. Obj is late-bound, so .Tab and .Name
+        ' Clicks are ignored while the owning tab is hidden. Obj is late-bound, so .Tab and .Tag
         ' are resolved at run time.
         If Obj.Tab.Visible = False Then Exit Sub
 
         'Busco el que ha sido pulsado
-        Dim Mi_OpMenu As OpcionesMenu = (From opMenu In ListaID Where opMenu.Tipo <> OpcionesMenu.TipoControl.tNinguno And opMenu.Nombre = Obj.Name Take 1)(0)
+        Dim Mi_OpMenu As OpcionesMenu = (From opMenu In ListaID Where opMenu.Tipo <> OpcionesMenu.TipoControl.tNinguno And opMenu.Nombre = Obj.Tag Take 1)(0)
 
         'Solo los RibbonTabContext tienen Tabs con Select
         If Mi_OpMenu.Tipo = OpcionesMenu.TipoControl.tTabContext Then
@@ -410,7 +410,7 @@ Partial Public Class cl_Ribbon
         End If
 
         Try
-            Dim Mi_OpMenu2 As OpcionesMenu = (From opMenu In ListaID Where opMenu.Tipo <> OpcionesMenu.TipoControl.tNinguno And opMenu.Nombre = Obj.Name Take 1)(0)
+            Dim Mi_OpMenu2 As OpcionesMenu = (From opMenu In ListaID Where opMenu.Tipo <> OpcionesMenu.TipoControl.tNinguno And opMenu.Nombre = Obj.Tag Take 1)(0)
 
             ' Both branches raise the same Ribbon_Click, so listeners receive the same call either
             ' way.

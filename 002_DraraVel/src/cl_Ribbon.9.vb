@@ -115,6 +115,7 @@ Partial Public Class cl_Ribbon
     End Sub
     Private Sub Temporizador_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Temporizador.Tick
         Temporizador.Enabled = False
+        prc_AplicaBusqueda()
     End Sub
     Public Sub prc_AplicaBusqueda()
         ' Showing the list can take focus from the text box. With mPerderFoco False, LostFocus

@@ -87,6 +87,15 @@ Public Class DraraVelTests
     End Sub
 
     <Fact>
+    Public Sub TabContextual_SeActivaYSeQuitaPorSuID()
+        Dim Grupo = MiRibbon.ContextualTabGroups.Single
+        Ribbon.prc_ActivaTabContext(cl_Ribbon.ContextTabs.GestionArticulos)
+        Assert.True(Grupo.Visible And Grupo.Tabs(0).Selected)
+        Ribbon.prc_QuitaTabContext(cl_Ribbon.ContextTabs.GestionArticulos)
+        Assert.False(Grupo.Visible)
+    End Sub
+
+    <Fact>
     Public Sub OpcionDeOtroClienteEspecial_QuedaOculta()
         Assert.True(Ribbon.OpcionMenu(112).Objeto.Visible)
         Assert.False(Ribbon.OpcionMenu(113).Objeto.Visible)

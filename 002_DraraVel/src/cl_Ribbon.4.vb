@@ -3,11 +3,11 @@ Partial Public Class cl_Ribbon : Implements IDisposable
     ''' <summary>
     ''' Hides the contextual tab group named by IDTab and clears the shortcut keys of its commands.
     ''' It then reselects the tab stored in UltimoTabVisible and puts that tab's shortcuts back.
-    ''' Only the first group whose Nombre matches is used, and only the first tab of each group is
+    ''' Only the first group whose ID matches is used, and only the first tab of each group is
     ''' scanned.
     ''' </summary>
     Public Sub prc_QuitaTabContext(ByVal IDTab As ContextTabs)
-        Dim MiTabContext As OpcionesMenu = (From id As OpcionesMenu In ListaID Where id.Nombre = IDTab.ToString Take 1).ElementAtOrDefault(0)
+        Dim MiTabContext As OpcionesMenu = (From id As OpcionesMenu In ListaID Where id.ID = IDTab Take 1).ElementAtOrDefault(0)
         Dim MiTab As OpcionesMenu
         If MiTabContext.Objeto IsNot Nothing Then
             MiTabContext.Objeto.visible = False

@@ -1,6 +1,9 @@
 Imports System.IO
 Imports System.Text
 
+' WinForms under Mono keeps one message loop a thread: the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Runs the connector as a user does: its exe, copied with its libraries into a folder of its own,
 ''' started under Mono beside "Conector ContaSOL.ini". The TXT folder and the ContaSOL folder are

@@ -60,10 +60,10 @@ Public Class Clase_ConectorContaSOL
                 End While
             End Using
         End If
-        If System.IO.File.Exists(CarpetaTxt & "ERRORES.TXT") = True Then Kill(CarpetaTxt & "ERRORES.TXT")
-        If System.IO.File.Exists(CarpetaTxt & "FINAL.TXT") = True Then Kill(CarpetaTxt & "FINAL.TXT")
         ' A trailing backslash is added because file names are appended to these folders directly.
         CarpetaTxt = IIf(Right(CarpetaTxt, 1) <> "\", Trim(CarpetaTxt & "\"), Trim(CarpetaTxt))
+        If System.IO.File.Exists(CarpetaTxt & "ERRORES.TXT") = True Then Kill(CarpetaTxt & "ERRORES.TXT")
+        If System.IO.File.Exists(CarpetaTxt & "FINAL.TXT") = True Then Kill(CarpetaTxt & "FINAL.TXT")
         CarpetaContaSol = IIf(Right(CarpetaContaSol, 1) <> "\", Trim(CarpetaContaSol & "\"), Trim(CarpetaContaSol))
         CodigoEmp = Trim(CodigoEmp)
         EjercicioEmp = Trim(EjercicioEmp)

@@ -1194,7 +1194,7 @@ Public Class Clase_ConectorContaSOL
 
                     Error_Pos = "00"
                     If prc_Campo(Linea) <> "R001" Then
-                        Me.TextoErrores = Me.TextoErrores & "IVA/IGIC soportado: (" & Reg & "/" & Error_Pos & ") Identificador de registro no válido." & vbCrLf
+                        Me.TextoErrores = Me.TextoErrores & "IVA/IGIC repercutido: (" & Reg & "/" & Error_Pos & ") Identificador de registro no válido." & vbCrLf
                         Exit While
                     End If
 
@@ -2005,7 +2005,7 @@ Public Class Clase_ConectorContaSOL
 
                     Error_Pos = "00"
                     If prc_Campo(Linea) <> "EC001" Then
-                        Me.TextoErrores = Me.TextoErrores & "Efectos de Compra: (" & Reg & "/" & Error_Pos & ") Identificador de registro no válido." & vbCrLf
+                        Me.TextoErrores = Me.TextoErrores & "Efectos de Cobro: (" & Reg & "/" & Error_Pos & ") Identificador de registro no válido." & vbCrLf
                         Exit While
                     End If
 

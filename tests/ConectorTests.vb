@@ -19,7 +19,7 @@ Public Class ConectorTests
     End Sub
 
     ''' <summary>The INI and an empty company database, ready for the TXT files.</summary>
-    Private Shared Function Preparado(ByVal ParamArray SqlAdicional() As String) As Conector
+    Friend Shared Function Preparado(ByVal ParamArray SqlAdicional() As String) As Conector
         Dim Programa As New Conector
         Programa.EscribirIni()
         Programa.CrearBaseDeDatos(SqlAdicional)

@@ -11,7 +11,7 @@ Public Class DraraVelTests
     Private ReadOnly Ventana As New System.Windows.Forms.Form
     Private ReadOnly MiRibbon As New C1Ribbon
     Private WithEvents Ribbon As cl_Ribbon
-    Private Pulsada As OpcionesMenu, Consulta As String
+    Private Pulsada As OpcionesMenu, Consulta As String, EnSplit As Boolean?
 
     Public Sub New()
         Ventana.Controls.Add(MiRibbon)
@@ -30,6 +30,10 @@ Public Class DraraVelTests
 
     Private Sub Ribbon_Ribbon_Consulta(ByVal Indice As OpcionesMenu, ByVal TextoBusqueda As String) Handles Ribbon.Ribbon_Consulta
         Pulsada = Indice : Consulta = TextoBusqueda
+    End Sub
+
+    Private Sub Ribbon_Ribbon_EnSplit(ByVal Estado As Boolean) Handles Ribbon.Ribbon_EnSplit
+        EnSplit = Estado
     End Sub
 
     ''' <summary>Calls a control's protected On... method, as a key or click on it does.</summary>
@@ -99,6 +103,28 @@ Public Class DraraVelTests
     Public Sub OpcionDeOtroClienteEspecial_QuedaOculta()
         Assert.True(Ribbon.OpcionMenu(112).Objeto.Visible)
         Assert.False(Ribbon.OpcionMenu(113).Objeto.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub PunteroSobreElSplit_LanzaRibbon_EnSplitAlEntrarYAlSalir()
+        ' The pointer sweeps the groups' rows until it comes over the split button.
+        For Y = 30 To MiRibbon.Height Step 5
+            For X = 0 To MiRibbon.Width Step 5
+                If EnSplit Is Nothing Then Lanza(MiRibbon, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, X, Y, 0))
+            Next
+        Next
+        Assert.True(EnSplit)
+        Lanza(MiRibbon, "OnMouseLeave", EventArgs.Empty)
+        Assert.False(EnSplit)
+    End Sub
+
+    <Fact>
+    Public Sub SegundoRibbon_DejaPintarAlPrimero()
+        Using Otra As New System.Windows.Forms.Form, OtroRibbon As New C1Ribbon, Imagen As New Bitmap(MiRibbon.Width, MiRibbon.Height)
+            Otra.Controls.Add(OtroRibbon)
+            Dim Segundo As New cl_Ribbon(OtroRibbon, "", "", False, "A", "255;255;255")
+            MiRibbon.DrawToBitmap(Imagen, New Rectangle(Point.Empty, Imagen.Size))
+        End Using
     End Sub
 
 End Class

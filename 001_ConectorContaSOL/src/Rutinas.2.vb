@@ -111,7 +111,7 @@ Partial Public Module Rutinas
                 labelaux.ForeColor = lblcolor
                 labelaux.Font = lblletra
             Case 1
-                Dim frm As Windows.Forms.Form = CType(grdAUX, Windows.Forms.Form)
+                Dim frm As Form = CType(grdAUX, Form)
 
                 Dim Alto As Integer
                 Dim AltoBarra As Integer

@@ -117,7 +117,7 @@ Partial Public Module Rutinas
 
     End Function
 
-    Public Sub prc_PosicionaFormulario(ByVal ControlFoco As Windows.Forms.Control, ByRef Formu As Windows.Forms.Form, Optional Posicion As ePosicionFormulario = ePosicionFormulario.DebajoAlineadoIzquierda, Optional EspacioLibre As Integer = 8)
+    Public Sub prc_PosicionaFormulario(ByVal ControlFoco As Windows.Forms.Control, ByRef Formu As Form, Optional Posicion As ePosicionFormulario = ePosicionFormulario.DebajoAlineadoIzquierda, Optional EspacioLibre As Integer = 8)
 
         ' Any error while positioning falls back to centring the form.
         On Error GoTo PonEnCentro

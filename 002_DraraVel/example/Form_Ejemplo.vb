@@ -3,7 +3,7 @@ Imports DraraVel
 
 ''' <summary>
 ''' The example: a ribbon that cl_Ribbon builds from Menu.xml and Iconos\IconosRibbon.zip beside the
-''' exe, and a label that shows what Ribbon_Click and Ribbon_Consulta report.
+''' exe, and a label that shows what Ribbon_Click, Ribbon_Consulta and Ribbon_EnSplit report.
 ''' </summary>
 Public Class Form_Ejemplo
     Inherits System.Windows.Forms.Form
@@ -26,6 +26,10 @@ Public Class Form_Ejemplo
 
     Private Sub Ribbon_Ribbon_Consulta(ByVal Indice As OpcionesMenu, ByVal TextoBusqueda As String) Handles Ribbon.Ribbon_Consulta
         lblAviso.Text = "Ribbon_Consulta: " & Indice.ID & " " & TextoBusqueda
+    End Sub
+
+    Private Sub Ribbon_Ribbon_EnSplit(ByVal Estado As Boolean) Handles Ribbon.Ribbon_EnSplit
+        lblAviso.Text = "Ribbon_EnSplit: " & Estado
     End Sub
 
 End Class

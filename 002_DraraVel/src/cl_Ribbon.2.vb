@@ -66,8 +66,8 @@ Partial Public Class cl_Ribbon
         TimPruebas(1).Reset() : TimPruebas(1).Start()
         If ArchivoLOG <> "" Then TextoLOG("Leyendo menú")
 
-        ' The collection is keyed by the option ID as a string. The parent lookup below relies on
-        ' that key, and enumeration follows insertion order.
+        ' Keyed by the option ID as a string, like F_ID, where the parent lookup below looks;
+        ' enumeration follows insertion order.
         F_IDAux = CrearOpcionesMenu.fnc_OpcionesMenu(Programa, OpcionRibbon)
         If ArchivoLOG <> "" Then TextoLOG("Abriendo archivo de imágenes")
         prc_AbrirZIP(Paths.AppPath & "\Iconos\IconosRibbon.zip")

@@ -26,8 +26,8 @@ Partial Public Class cl_Ribbon
         ' Objeto gets fnc_Clonar's result while the caller receives NuevoBoton, so later lookups
         ' by Objeto depend on what fnc_Clonar returns.
         Nodo.Objeto = fnc_Clonar(NuevoBoton)
-        ' Collection.Add throws on a repeated key, so the first node registered under a key stays
-        ' in F_ID; Objeto is still updated on the F_IDAux node.
+        ' Collection.Add throws on a repeated key, so only the first node registered under a key
+        ' stays in F_ID, with its Objeto.
         If Not F_ID.Contains(Clave) Then
             F_ID.Add(Nodo, Clave)
         End If

@@ -168,7 +168,7 @@ Public Class cmbCOM
 
     Dim vFactorPantalla As SizeF = New SizeF(1, 1)
     Protected Overrides Sub ScaleControl(ByVal factor As SizeF, ByVal specified As BoundsSpecified)
-        ' As in ComboItems: the form's scaling factor, 1,1 until the form scales.
+        ' The form's scaling factor, 1,1 until the form scales.
         vFactorPantalla = factor
         MyBase.ScaleControl(factor, specified)
     End Sub

@@ -496,7 +496,7 @@ Partial Public Class txtTEX
 #End Region
 
     Protected Overrides Sub ScaleControl(ByVal factor As SizeF, ByVal specified As BoundsSpecified)
-        ' As in ComboItems: the form's scaling factor, 1,1 until the form scales.
+        ' The form's scaling factor, 1,1 until the form scales.
         VFactorPantalla = factor
         MyBase.ScaleControl(factor, specified)
     End Sub

@@ -2,7 +2,8 @@
 ' that DraraVel calls, written from its callers. It is plain: it paints its tabs, the selected tab's
 ' groups and their items, hosts the controls put in it, and raises Click (items, launchers),
 ' DropDown (split buttons and menus, which then list their items) and Select (tabs) when one is
-' clicked, and no more.
+' clicked, MouseEnter and MouseLeave as the pointer comes over an item and leaves it, and
+' MeasureItem and DrawItem for the owner-drawn items of a drop-down list, and no more.
 Namespace C1.Win.C1Ribbon
 
     Public Enum ContextualTabColor
@@ -44,12 +45,13 @@ Namespace C1.Win.C1Ribbon
         ToggledToPressedText
     End Enum
 
-    ''' <summary>The brushes the ribbon paints with, by their use.</summary>
+    ''' <summary>The brushes the ribbon paints with, by their use: its own copy of each one given.</summary>
     Public Class BrushSet
         Friend ReadOnly Brochas As New Dictionary(Of StyleBrush, Brush)
 
         Public Sub SetBrush(ByVal style As StyleBrush, ByVal brush As Brush)
-            Brochas(style) = brush
+            If Brochas.ContainsKey(style) Then Brochas(style).Dispose()
+            Brochas(style) = CType(brush.Clone, Brush)
         End Sub
 
         Friend Function Brocha(ByVal style As StyleBrush, ByVal Defecto As Brush) As Brush
@@ -208,6 +210,11 @@ Namespace C1.Win.C1Ribbon
             End Get
         End Property
 
+        ''' <summary>Raises MouseEnter when the pointer comes over the item, MouseLeave when it leaves.</summary>
+        Friend Sub Encima(ByVal Entra As Boolean)
+            If Entra Then RaiseEvent MouseEnter(Me, EventArgs.Empty) Else RaiseEvent MouseLeave(Me, EventArgs.Empty)
+        End Sub
+
         ''' <summary>What a click on the item does: it raises Click.</summary>
         Public Overridable Sub PerformClick()
             RaiseEvent Click(Me, EventArgs.Empty)
@@ -283,6 +290,35 @@ Namespace C1.Win.C1Ribbon
         Public Property OwnerDraw As Boolean
         Public Event DrawItem As EventHandler(Of DrawItemEventArgs)
         Public Event MeasureItem As EventHandler(Of MeasureItemEventArgs)
+
+        Friend Function Mide() As Size
+            Dim e As New MeasureItemEventArgs
+            RaiseEvent MeasureItem(Me, e)
+            Return New Size(e.ItemWidth, e.ItemHeight)
+        End Function
+
+        Friend Sub Dibuja(ByVal Graphics As Graphics, ByVal Bounds As Rectangle)
+            RaiseEvent DrawItem(Me, New DrawItemEventArgs(Graphics, Bounds))
+        End Sub
+    End Class
+
+    ''' <summary>A row of a drop-down list that its OwnerDraw button measures and paints.</summary>
+    Friend Class FilaDibujada
+        Inherits ToolStripMenuItem
+        Private ReadOnly Boton As RibbonButton
+
+        Public Sub New(ByVal Boton As RibbonButton)
+            MyBase.New(Boton.Text)
+            Me.Boton = Boton
+        End Sub
+
+        Public Overrides Function GetPreferredSize(ByVal constrainingSize As Size) As Size
+            Return Boton.Mide()
+        End Function
+
+        Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
+            Boton.Dibuja(e.Graphics, New Rectangle(Point.Empty, Size))
+        End Sub
     End Class
 
     Public Class RibbonToggleButton
@@ -294,12 +330,20 @@ Namespace C1.Win.C1Ribbon
                 Return mPressed
             End Get
             Set(ByVal value As Boolean)
-                mPressed = value : Cambia()
+                mPressed = value
+                ' In a toggle group, pressing one button releases the others.
+                If value AndAlso TypeOf Parent Is RibbonToggleGroup Then
+                    For Each Otro In CType(Parent, RibbonToggleGroup).Items.OfType(Of RibbonToggleButton).Where(Function(b) b IsNot Me)
+                        Otro.Pressed = False
+                    Next
+                End If
+                Cambia()
             End Set
         End Property
 
+        ''' <summary>Toggles the button, but leaves it pressed in a group that can't have all its buttons up.</summary>
         Public Overrides Sub PerformClick()
-            Pressed = Not Pressed
+            If Not (Pressed AndAlso TypeOf Parent Is RibbonToggleGroup AndAlso Not CType(Parent, RibbonToggleGroup).AllowAllButtonsUp) Then Pressed = Not Pressed
             MyBase.PerformClick()
         End Sub
     End Class
@@ -420,6 +464,7 @@ Namespace C1.Win.C1Ribbon
         Inherits Control
         Private Const AltoFila As Integer = 22, AltoTabs As Integer = 26
         Private Seleccionada As RibbonTab
+        Private Apuntado As RibbonItem
         Private ReadOnly Zonas As New List(Of KeyValuePair(Of Rectangle, Object))
 
         Public ReadOnly Property Tabs As RibbonTabCollection
@@ -534,6 +579,24 @@ Namespace C1.Win.C1Ribbon
             Invalidate()
         End Sub
 
+        ''' <summary>Raises MouseLeave on the item the pointer leaves and MouseEnter on the one it comes over.</summary>
+        Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
+            MyBase.OnMouseMove(e)
+            Apunta(TryCast(Zonas.FirstOrDefault(Function(z) z.Key.Contains(e.Location)).Value, RibbonItem))
+        End Sub
+
+        Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
+            MyBase.OnMouseLeave(e)
+            Apunta(Nothing)
+        End Sub
+
+        Private Sub Apunta(ByVal Item As RibbonItem)
+            If Item Is Apuntado Then Return
+            If Apuntado IsNot Nothing Then Apuntado.Encima(False)
+            Apuntado = Item
+            If Item IsNot Nothing Then Item.Encima(True)
+        End Sub
+
         ''' <summary>Clicks an item; split buttons and menus then list their items below it.</summary>
         Private Sub Pulsa(ByVal Item As RibbonItem, ByVal R As Rectangle)
             If Not TypeOf Item Is RibbonMenu Then Item.PerformClick()
@@ -552,7 +615,8 @@ Namespace C1.Win.C1Ribbon
                 ElseIf TypeOf Item Is RibbonSeparator Then
                     Lista.Add(New ToolStripSeparator)
                 Else
-                    Dim Opcion As New ToolStripMenuItem(Item.Text, Item.SmallImage) With {.Enabled = Item.Enabled}
+                    Dim Opcion As ToolStripMenuItem = If(TypeOf Item Is RibbonButton AndAlso CType(Item, RibbonButton).OwnerDraw, New FilaDibujada(CType(Item, RibbonButton)), New ToolStripMenuItem(Item.Text, Item.SmallImage))
+                    Opcion.Enabled = Item.Enabled
                     Dim Pulsado = Item
                     If TypeOf Item Is RibbonDropDownBase Then
                         Opcion.DropDownItems.AddRange(Desplegable(CType(Item, RibbonDropDownBase).Items))

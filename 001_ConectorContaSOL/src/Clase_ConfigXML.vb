@@ -3,7 +3,8 @@ Imports System.Xml
 
 ''' <summary>
 ''' Settings live under the root &lt;configuration&gt;; spaces in section and key names become
-''' underscores. Every read or write reloads the file from disk first.
+''' underscores. Every read, and every write while saving automatically, reloads the file from
+''' disk first.
 ''' </summary>
 Public Class Clase_ConfigXML
 
@@ -144,8 +145,8 @@ Public Class Clase_ConfigXML
     End Sub
 
     ''' <summary>
-    ''' A missing file is created with an empty root; a file that fails to parse raises no error
-    ''' here.
+    ''' A missing file is created with an empty root; a file that fails to parse raises the load
+    ''' error.
     ''' </summary>
     Public Sub prc_Leer()
         Dim strFicheroLeer As String = mFicheroCfg
@@ -157,11 +158,7 @@ Public Class Clase_ConfigXML
             configXml.LoadXml(xCrear.ToString)
             configXml.Save(strFicheroLeer)
         Else
-            Try
-                configXml.Load(strFicheroLeer)
-            Catch ex As Exception
-
-            End Try
+            configXml.Load(strFicheroLeer)
         End If
     End Sub
 
@@ -197,8 +194,8 @@ Public Class Clase_ConfigXML
             File.Copy(NombreFicheroCfg, NombreFicheroCfg & ".bak")
         Else
             If File.Exists(NombreFicheroCfg & ".bak") Then
-                ' configXml is not reloaded from the restored copy; every Get and Set calls
-                ' prc_Leer before using it.
+                ' configXml is not reloaded from the restored copy; every Get, and every Set while
+                ' saving automatically, calls prc_Leer before using it.
                 File.Delete(NombreFicheroCfg)
                 File.Copy(NombreFicheroCfg & ".bak", NombreFicheroCfg)
             Else
@@ -299,7 +296,7 @@ Public Class Clase_ConfigXML
     ''' CreateElement.
     ''' </summary>
     Private Sub fnc_SetValue(ByVal Seccion As String, ByVal Clave As String, ByVal Valor As String)
-        prc_Leer()
+        If mGuardarAutomaticamente Then prc_Leer()
         ' reemplazar los espacios en el nombre de la sección
         Seccion = Seccion.Replace(" ", "_")
         Clave = Clave.Replace(" ", "_")
@@ -337,7 +334,7 @@ Public Class Clase_ConfigXML
     ''' form.
     ''' </summary>
     Private Sub fnc_cfgSetKeyValue(ByVal Seccion As String, ByVal Clave As String, ByVal Valor As String)
-        prc_Leer()
+        If mGuardarAutomaticamente Then prc_Leer()
         ' reemplazar los espacios en el nombre de la sección
         Seccion = Seccion.Replace(" ", "_")
         Clave = Clave.Replace(" ", "_")

@@ -134,7 +134,7 @@ Public Class Clase_Usuario
                 ' MStream.Length > 1 is false and it reads back as Nothing.
                 Dim MStream As New System.IO.MemoryStream(CType(Reg("IMAUSU"), Byte()))
                 If MStream.Length > 1 Then Imagen = Image.FromStream(MStream) Else Imagen = Nothing
-                MStream.Close()
+                If Imagen Is Nothing Then MStream.Close()
             End If
         End If
 
@@ -227,6 +227,10 @@ Public Class Clase_Usuario
             Col.Add(cATAUSU, "ATAUSU")
             Col.Add(cBCFUSU, "BCFUSU")
             If Not cImagen Is Nothing Then
+                Using MSImagen As New System.IO.MemoryStream
+                    cImagen.Save(MSImagen, System.Drawing.Imaging.ImageFormat.Png)
+                    Col.Add(MSImagen.ToArray(), "IMAUSU")
+                End Using
             Else
                 ' New Byte(0) {} is a one-byte array, the marker the reader turns back into
                 ' Nothing.

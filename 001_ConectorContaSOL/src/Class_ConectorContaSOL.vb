@@ -136,7 +136,9 @@ Public Class Clase_FichaUsuario2
             Else
                 If CType(DBs("IMAUSU"), Byte()).Length > 0 Then
                     Dim ms As New IO.MemoryStream(CType(DBs("IMAUSU"), Byte()))
-                    cImagen = Image.FromStream(ms)
+                    Dim imgOrigen As Image = Image.FromStream(ms)
+                    cImagen = New Bitmap(imgOrigen)
+                    imgOrigen.Dispose()
                     ms.Close()
                 End If
             End If
@@ -158,6 +160,10 @@ Public Class Clase_FichaUsuario2
 
             On Error GoTo 0
             If Not cImagen Is Nothing Then
+                Using MSImagen As New System.IO.MemoryStream
+                    cImagen.Save(MSImagen, System.Drawing.Imaging.ImageFormat.Png)
+                    .Add(MSImagen.ToArray(), "IMAUSU")
+                End Using
             End If
             .Add(cAccGES, "GESUSU")
             .Add(cAccCON, "CONUSU")

@@ -117,7 +117,7 @@ Public Module ControlsExtensions
         If Row < grdAUX.TopRow OrElse Row > grdAUX.BottomRow Then
             'no está entre las filas visibles
             Return False
-        ElseIf Not grdAUX.GetCellRect(Row, grdAUX.LeftCol).Top > grdAUX.ScrollableRectangle.Top Then
+        ElseIf Not grdAUX.GetCellRect(Row, grdAUX.LeftCol).Top >= grdAUX.ScrollableRectangle.Top Then
             'el inicio de la línea no está visible
             Return False
         ElseIf Not grdAUX.GetCellRect(Row, grdAUX.LeftCol).Bottom < grdAUX.ScrollableRectangle.Bottom Then

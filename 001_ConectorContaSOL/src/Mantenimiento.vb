@@ -197,16 +197,16 @@ Public Class Mantenimiento
         Sql = Sql.Replace("DISTINCTROW", "DISTINCT")
 
 
-        Sql = Sql.ToUpper.Replace("DATE()", "CONVERT (date, GETDATE())")
+        Sql = System.Text.RegularExpressions.Regex.Replace(Sql, "DATE\(\)", "CONVERT (date, GETDATE())", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
-        Sql = Sql.ToUpper.Replace("DATEADD('YYYY',", "DATEADD(YYYY,")
-        Sql = Sql.ToUpper.Replace("DATEDIFF('YYYY',", "DATEDIFF(YYYY,")
+        Sql = System.Text.RegularExpressions.Regex.Replace(Sql, "DATEADD\('YYYY',", "DATEADD(YYYY,", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+        Sql = System.Text.RegularExpressions.Regex.Replace(Sql, "DATEDIFF\('YYYY',", "DATEDIFF(YYYY,", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
 
 
         ' DELETE a.* FROM tablas a WHERE condición SQLServer da fallos
         ' Si sólo hay una tabla substituimos el borrado por DELETE FROM tabla WHERE condición
         If Mid(Sql, 1, 7).ToUpper = "DELETE " Then
-            If Mid(Sql, 13, 8).ToUpper = ".* FROM " Then Sql = Sql.Replace(".* FROM ", " FROM ")
+            If Mid(Sql, 13, 8).ToUpper = ".* FROM " Then Sql = System.Text.RegularExpressions.Regex.Replace(Sql, "\.\* FROM ", " FROM ", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
         End If
 
         Dim IndAChar As Integer = 0
@@ -533,7 +533,7 @@ Public Class Mantenimiento
         strSQL += CamposSelect & " " & FicherosFrom & " "
         If Paginar Then
             If EsSoloSaberTotalRegs Then
-                strSQL = "SELECT COUNT(*) " & FicherosFrom
+                strSQL = "SELECT COUNT(*) " & FicherosFrom & " "
                 ValorClave = Nothing
             End If
 
@@ -553,7 +553,6 @@ Public Class Mantenimiento
                     strSQL += "WHERE " & Sql & ">'" & FormatSQL(ValorClave) & "'"
                 End If
                 If Filtros <> "" Then strSQL += " AND " & Filtros
-                If Not EsSoloSaberTotalRegs Then strSQL += " ORDER BY " & Sql
             End If
         Else
             If EsSoloUnRegWhere <> "" Or Filtros <> "" Then
@@ -570,6 +569,8 @@ Public Class Mantenimiento
 
         If Not Paginar Then
             If Order <> "" Then strSQL += " ORDER BY " & Order
+        ElseIf EsSoloUnRegWhere = "" And Not EsSoloSaberTotalRegs Then
+            strSQL += " ORDER BY " & Sql
         End If
 
         Return strSQL

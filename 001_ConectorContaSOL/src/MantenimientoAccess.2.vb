@@ -44,12 +44,14 @@ Partial Public Class MantenimientoAccess
         End If
         TextoLOG("CargaTabla " & Seleccion)
 
+        Dim dr As OleDbDataReader = Nothing
+        Dim ORegistro As OleDbCommand = Nothing
+
         Try
 
             col1 = New Microsoft.VisualBasic.Collection
 
-            Dim dr As OleDbDataReader
-            Dim ORegistro As New OleDbCommand(Seleccion, Conexion(fnc_NumeroConn(Ubicacion)))
+            ORegistro = New OleDbCommand(Seleccion, Conexion(fnc_NumeroConn(Ubicacion)))
             ' A command on a connection with a pending local transaction must carry that
             ' transaction, or OleDb refuses to run it.
             If EnTransaccion() Then ORegistro.Transaction = ActualTransaccion
@@ -68,7 +70,11 @@ Partial Public Class MantenimientoAccess
 
                         If IndiceTabla <> "" Then
                             If dr.GetName(j) = IndiceTabla Then
-                                Valor1 = Valor
+                                If IsDBNull(Valor) Then
+                                    Valor1 = ""
+                                Else
+                                    Valor1 = Valor
+                                End If
                             End If
                         End If
 
@@ -131,6 +137,9 @@ Partial Public Class MantenimientoAccess
             col1 = New Microsoft.VisualBasic.Collection
 
         Finally
+
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
+            If ORegistro IsNot Nothing Then ORegistro.Dispose()
 
             'si le llaman desde otra rutina, no cierra la conexión
             fnc_CierraConexion(False)
@@ -470,9 +479,9 @@ Partial Public Class MantenimientoAccess
         If EnTransaccion() Then ORegistro.Transaction = ActualTransaccion
         TextoLOG("LeerRegSel " & Seleccion)
 
+        Dim dr As OleDbDataReader = Nothing
         Try
 
-            Dim dr As OleDbDataReader
             dr = ORegistro.ExecuteReader()
             If dr.HasRows Then
                 dr.Read()
@@ -507,6 +516,9 @@ Partial Public Class MantenimientoAccess
             Return New Collection   ' En caso de tratarse de nombres de tablas que no existen
 
         Finally
+
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
+            ORegistro.Dispose()
 
             'si le llaman desde otra rutina, no cierra la conexión
             fnc_CierraConexion(False)
@@ -637,9 +649,9 @@ Partial Public Class MantenimientoAccess
         ' Seleccion1 does not change the query that runs.
         prc_InicilizaControlNulos1(Seleccion1, NomTabla, ColCamposTablas)
 
+        Dim dr As OleDbDataReader = Nothing
         Try
 
-            Dim dr As OleDbDataReader
             dr = ORegistro.ExecuteReader()
             If dr.HasRows Then
                 dr.Read()
@@ -697,6 +709,9 @@ Partial Public Class MantenimientoAccess
             Return New Collection   ' En caso de tratarse de nombres de tablas que no existen
 
         Finally
+
+            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
+            ORegistro.Dispose()
 
             'si le llaman desde otra rutina, no cierra la conexión
             fnc_CierraConexion(False)

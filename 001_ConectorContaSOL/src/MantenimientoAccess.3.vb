@@ -107,7 +107,7 @@ ErrControlError:
         Dim Tipo As String
 
         On Error Resume Next
-        Tipo = Registro.Item(CampoTablaPpal).DataType.ToString
+        Tipo = Registro.GetFieldType(Registro.GetOrdinal(CampoTablaPpal)).ToString
         If Err.Number <> 0 Then
             If File.Exists(Rutinas.appPath(False) & "\Programando.ini") Then
                 Mensajes.msgTexto("Falta campo " & CampoTablaPpal & " en la consulta", 0, "", False, "", False, Nothing, False, False, Nothing, False, False, Nothing, False, False, Nothing, False)
@@ -220,9 +220,14 @@ ErrControlError:
                 x = Seleccion.Substring(j, k - j + 1)
             End If
 
+            m = -1
             Do
                 j = k + 1
-                i = Seleccion.IndexOf(" ON ", j)
+                If m = -1 Then
+                    i = Seleccion.IndexOf(" ON ", j)
+                Else
+                    i = m
+                End If
                 If i = -1 Then
                     If File.Exists(Rutinas.appPath(False) & "\Programando.ini") Then
                         Mensajes.msgTexto("Falta ON en la orden sql cerca de " & Seleccion.Substring(k), 0, "", False, "", False, Nothing, False, False, Nothing, False, False, Nothing, False, False, Nothing, False)
@@ -276,8 +281,10 @@ ErrControlError:
                         CamposSubTabla = Colleccion.Item("CAMPOS_SUBTABLA")
                     End If
 
-                    CamposSubTabla.Add(CamposTablaPpal, "CAMPOTABLAPPAL")
-                    CamposSubTabla.Add(CamposSubTabla2, "CAMPOSUBTABLA")
+                    If Not CamposSubTabla.Contains("CAMPOTABLAPPAL") Then
+                        CamposSubTabla.Add(CamposTablaPpal, "CAMPOTABLAPPAL")
+                        CamposSubTabla.Add(CamposSubTabla2, "CAMPOSUBTABLA")
+                    End If
                 End If
 
                 j = k + 1
@@ -335,7 +342,7 @@ ErrControlError:
                     Else
                         Campo = CamposSubTabla.Item("CAMPOTABLAPPAL")
                     End If
-                    If Colleccion.Item("ALIAS") <> "" Then
+                    If kk = 1 AndAlso Colleccion.Item("ALIAS") <> "" Then
                         ' An aliased subtable field is renamed with AS so the result column
                         ' carries the alias. prc_InicilizaControlNulos2 builds the same name to
                         ' look it up.
@@ -470,7 +477,7 @@ ErrControlError:
             timCierraConexion.Stop()
             timCierraConexion.Start()
         End If
-        Dim Sqlda As OleDb.OleDbDataReader
+        Dim Sqlda As OleDb.OleDbDataReader = Nothing
         Dim comando As OleDb.OleDbCommand
         Dim MiSelect As String
         Dim field As Object
@@ -506,7 +513,7 @@ ErrControlError:
                 ' Numbers are written into the SQL as text and enums as their integer value. Dates
                 ' go through FormatoSQL.
                 If TypeOf (Campos(i + 1)) Is Integer Or TypeOf (Campos(i + 1)) Is Long Or TypeOf (Campos(i + 1)) Is Short Or TypeOf (Campos(i + 1)) Is UInteger Or TypeOf (Campos(i + 1)) Is ULong Or TypeOf (Campos(i + 1)) Is UShort Or TypeOf (Campos(i + 1)) Is Double Then
-                    MiSelect = MiSelect & Campos(i).ToString & "=" & Campos(i + 1).ToString & " AND "
+                    MiSelect = MiSelect & Campos(i).ToString & "=" & Convert.ToString(Campos(i + 1), System.Globalization.CultureInfo.InvariantCulture) & " AND "
                 ElseIf TypeOf (Campos(i + 1)) Is [Enum] Then
                     MiSelect = MiSelect & Campos(i).ToString & "=" & CType(Campos(i + 1), Integer).ToString & " AND "
                 ElseIf TypeOf (Campos(i + 1)) Is Date Or TypeOf (Campos(i + 1)) Is DateTime Then
@@ -559,6 +566,7 @@ ErrControlError:
             Debug.Print("LeerRegistroNuevo(" & Tabla & ")" & vbCrLf & ex.Message)
             LeerRegistroNuevo = New Collection
         Finally
+            If Sqlda IsNot Nothing AndAlso Not Sqlda.IsClosed Then Sqlda.Close()
             fnc_CierraConexion(False)
             MantenerConexion = False
 

@@ -133,11 +133,11 @@ Partial Public Class MantenimientoAccess
                TypeOf ParamCampos(i + 1) Is Double Or
                TypeOf ParamCampos(i + 1) Is Single Then
 
-                WhereSQL += ParamCampos(i).ToString & "=" & ParamCampos(i + 1).ToString & " AND "
+                WhereSQL += ParamCampos(i).ToString & "=" & Convert.ToString(ParamCampos(i + 1), System.Globalization.CultureInfo.InvariantCulture) & " AND "
                 ' The test is true for every pair except the last, so WHERE for the automatic code
                 ' holds all key fields but the code field itself. Example: three pairs give a
                 ' length of 6; i = 0 and 2 pass, while i = 4 gives 4 - 6 + 2 = 0 and is left out.
-                If i - ParamCampos.Length + 2 < 0 Then WhereSQLAUTO += ParamCampos(i).ToString & "=" & ParamCampos(i + 1).ToString & " AND "
+                If i - ParamCampos.Length + 2 < 0 Then WhereSQLAUTO += ParamCampos(i).ToString & "=" & Convert.ToString(ParamCampos(i + 1), System.Globalization.CultureInfo.InvariantCulture) & " AND "
 
             ElseIf TypeOf ParamCampos(i + 1) Is System.Enum Then
                 WhereSQL += ParamCampos(i).ToString & "=" & CInt(ParamCampos(i + 1)).ToString & " AND "
@@ -184,8 +184,13 @@ Partial Public Class MantenimientoAccess
         If Err.Number <> 0 And Reintento = 0 Then
             System.Diagnostics.Debug.Print("EscribeRegistroNuevo(" & Tabla & ")" & vbCrLf & vbCrLf & Err.Description)
             Reintento += 1
-            Return EscribirRegistroNuevo(Tabla, Registro, Accion, Ubicacion, CodAut, NomCampo, ValCampo, NomCampo2, ValCampo2, NomCampo3, ValCampo3, NomCampo4, ValCampo4, NomCampo5, ValCampo5, NomCampo6, ValCampo6)
+            Return EscribirRegistroNuevo(Tabla, Registro, Accion, Ubicacion, CodAut, NomCampo, ValCampo, NomCampo2, ValCampo2, NomCampo3, ValCampo3, NomCampo4, ValCampo4, NomCampo5, ValCampo5, NomCampo6, ValCampo6, MaxCodigoAuto)
         ElseIf Err.Number <> 0 And Reintento > 0 Then
+            Adaptador.Dispose()
+            ComandoOLEDB.Dispose()
+            DatosSET.Dispose()
+            fnc_CierraConexion(False)
+            MantenerConexion = False
             Return False
         Else
             Reintento = 0
@@ -233,7 +238,17 @@ Partial Public Class MantenimientoAccess
                 Adaptador = New OleDbDataAdapter(ConsultaSQL, Conexion(fnc_NumeroConn(Ubicacion)))
                 prc_ParametrosWhere(Adaptador.SelectCommand, ParamWhereAuto)
                 If EnTransaccion Then Adaptador.SelectCommand.Transaction = ActualTransaccion
+                Err.Number = 0
                 Adaptador.Fill(DatosSET, "Count")
+                If Err.Number <> 0 Then
+                    V_UltimoErrorDB = Err.Description
+                    Adaptador.Dispose()
+                    ComandoOLEDB.Dispose()
+                    DatosSET.Dispose()
+                    fnc_CierraConexion(False)
+                    MantenerConexion = False
+                    Return False
+                End If
 
                 If DatosSET.Tables.Contains("Count") Then
 
@@ -467,7 +482,7 @@ Partial Public Class MantenimientoAccess
 
                 ' OLE DB binds parameters by position, not by name, so the SET list and the
                 ' Parameters collection must be built in the same order.
-                UpdateSQLok += NombreCampo(IndCampo) & " = " & "@" & NombreCampo(IndCampo) & ", "
+                UpdateSQLok += "[" & NombreCampo(IndCampo) & "] = " & "@" & Replace(Replace(NombreCampo(IndCampo), "-", ""), " ", "") & ", "
 
                 Dim param As OleDbParameter = ComandoOLEDB.Parameters.AddWithValue("@" & NombreCampo(IndCampo), ValorCampo(IndCampo))
 
@@ -616,10 +631,10 @@ Partial Public Class MantenimientoAccess
         Dim Val As Decimal
         Dim PosP As Integer
 
-        ' Passing through Single keeps about 7 significant digits. Example: 12345.6789 becomes
-        ' 12345.68 and counts 2.
-        Val = New Decimal(Convert.ToSingle(Numero))
-        NumCad = Str(Val)
+        ' Trailing zeros are removed so that only significant decimals are counted. Example:
+        ' 12.50 counts 1.
+        Val = Numero
+        NumCad = Str(Val).TrimEnd("0"c)
 
         PosP = NumCad.LastIndexOf(".")
 

@@ -53,7 +53,7 @@ Partial Public Class MantenimientoAccess
                 Or TypeOf Campos(x + 1) Is ULong _
                 Or TypeOf Campos(x + 1) Is UShort _
                 Or TypeOf Campos(x + 1) Is Double Then
-                    ConsultaSQL &= Campos(x).ToString & " = " & Campos(x + 1).ToString & " AND "
+                    ConsultaSQL &= Campos(x).ToString & " = " & Convert.ToString(Campos(x + 1), System.Globalization.CultureInfo.InvariantCulture) & " AND "
                 ElseIf TypeOf Campos(x + 1) Is System.Enum Then
                     ConsultaSQL &= Campos(x).ToString & " = " & CInt(Campos(x + 1)).ToString & " AND "
                 ElseIf TypeOf Campos(x + 1) Is DateTime _
@@ -328,6 +328,7 @@ Partial Public Class MantenimientoAccess
                 SQL = "SELECT * FROM F_APU WHERE DIAAPU=" & Registro("DIAAPU") & " AND FECAPU = " & CDate(Registro("FECAPU")).FormatoSQL(True) & " AND ASIAPU = " & Registro("ASIAPU") & " ORDER BY ORDAPU;"
 
                 Dat_Mod = New OleDbDataAdapter(SQL, Conexion(fnc_NumeroConn(Ubic)))
+                If EnTransaccion Then Dat_Mod.SelectCommand.Transaction = ActualTransaccion
                 ' The builder derives the INSERT and UPDATE commands from this SELECT. The
                 ' brackets quote column names that could clash with SQL keywords.
                 Builder = New OleDbCommandBuilder(Dat_Mod)
@@ -344,6 +345,7 @@ Partial Public Class MantenimientoAccess
                         Registro.Remove("ORDAPU")
                         Registro.Add(Tabla.Rows(Tabla.Rows.Count - 1).Item("ORDAPU") + 1, "ORDAPU")
                     Else
+                        If Registro.Contains("ORDAPU") Then Registro.Remove("ORDAPU")
                         Registro.Add(1, "ORDAPU")
                     End If
                 End If
@@ -354,6 +356,7 @@ Partial Public Class MantenimientoAccess
                 SQL = "SELECT * FROM F_APU WHERE DIAAPU=" & Registro("DIAAPU") & " AND FECAPU = " & CDate(Registro("FECAPU")).FormatoSQL(True) & " AND ASIAPU = " & Registro("ASIAPU") & " AND ORDAPU = " & Registro("ORDAPU") & " ORDER BY ORDAPU;"
 
                 Dat_Mod = New OleDbDataAdapter(SQL, Conexion(fnc_NumeroConn(Ubic)))
+                If EnTransaccion Then Dat_Mod.SelectCommand.Transaction = ActualTransaccion
                 Builder = New OleDbCommandBuilder(Dat_Mod)
                 Builder.QuotePrefix = "["
                 Builder.QuoteSuffix = "]"
@@ -517,7 +520,7 @@ PeASac:
             Or TypeOf VarValores(Contador) Is ULong _
             Or TypeOf VarValores(Contador) Is UShort _
             Or TypeOf VarValores(Contador) Is Double Then
-                SQL &= VarValores(Contador).ToString
+                SQL &= Convert.ToString(VarValores(Contador), System.Globalization.CultureInfo.InvariantCulture)
             ElseIf TypeOf VarValores(Contador) Is System.Enum Then
                 SQL &= CInt(VarValores(Contador)).ToString
                 'En muchas tables se utilizaba el tipo CDate (que si coincide con el tipo SQL Date), en otras el Single y por ultimo DateTime
@@ -534,6 +537,7 @@ PeASac:
         SQL = Left(SQL, SQL.Length - 4)
 
         cmOrdenSQL = New OleDbCommand(SQL, Conexion(fnc_NumeroConn(Ubicacion)))
+        If EnTransaccion Then cmOrdenSQL.Transaction = ActualTransaccion
         For Each Parametro As Object In Parametros
             cmOrdenSQL.Parameters.AddWithValue("?", Parametro)
         Next
@@ -542,8 +546,8 @@ PeASac:
 
         TextoLOG("ExisteCodigo " & Tabla)
 
+        Dim Registro As OleDbDataReader = Nothing
         Try
-            Dim Registro As OleDbDataReader
 
             Registro = cmOrdenSQL.ExecuteReader()
             ' Any row found makes the result True; the reader is still read to the end.
@@ -561,6 +565,8 @@ PeASac:
             ' too.
             Exit Function
         Finally
+            If Registro IsNot Nothing AndAlso Not Registro.IsClosed Then Registro.Close()
+            cmOrdenSQL.Dispose()
             fnc_CierraConexion(False)
             MantenerConexion = False
         End Try

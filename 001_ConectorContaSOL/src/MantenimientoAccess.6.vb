@@ -381,8 +381,10 @@ Partial Public Class MantenimientoAccess
             dsConsulta = New DataSet
             daEscritura = New OleDb.OleDbDataAdapter(strConsulta, Conexion(fnc_NumeroConn(Ubicacion)))
             daEscritura.MissingSchemaAction = MissingSchemaAction.AddWithKey
+            If EnTransaccion = True Then daEscritura.SelectCommand.Transaction = ActualTransaccion
             daEscritura.Fill(dsConsulta, Tabla)
             Dim blnResultado As Boolean
+            Dim blnLotesOk As Boolean = True
             For Each A In dsConsulta.Tables(0).Columns
                 strColumnasIns = strColumnasIns & "[" & A.ColumnName & "], "
                 strTodosSignosInt = strTodosSignosInt & " ?, "
@@ -433,7 +435,7 @@ Partial Public Class MantenimientoAccess
                             ' doubled, so O'Neil becomes 'O''Neil'.
                             Select Case B.DataType.FullName
                                 'si es número no pone comillas
-                                Case "System.Int32", "System.Integer", "System.Int16", "System.Long", "System.Byte", "System.Decimal", "System.Double", "System.Single"
+                                Case "System.Int32", "System.Integer", "System.Int16", "System.Int64", "System.Long", "System.Byte", "System.Decimal", "System.Double", "System.Single"
                                     strConsulta = strConsulta & "[" & B.ColumnName & "] = " & Convert.ToString(Convert.ChangeType(A(B.ColumnName), B.DataType), Globalization.CultureInfo.InvariantCulture) & " AND "
                                 Case "System.DateTime"
                                     strConsulta = strConsulta & "[" & B.ColumnName & "] = " & CDate(A(B.ColumnName)).FormatoSQL(True) & " AND "
@@ -457,7 +459,7 @@ Partial Public Class MantenimientoAccess
                     If J Mod 100 = 0 Then
                         ' Drops the trailing "OR " (3 chars).
                         strConsulta = "SELECT * FROM " & Tabla & " WHERE " & Left(strConsulta, strConsulta.Length - 3)
-                        fnc_EscribeRegistros(Tabla, Registros, Conexion(fnc_NumeroConn(Ubicacion)), strConsulta, I, J - 1, strCadenaInsert, strCadenaUpdate, astrClaves, barAUX, EtiquetaInformativa, InsertarTextoLblFIC, NumLeidos, NumLecturas)
+                        If Not fnc_EscribeRegistros(Tabla, Registros, Conexion(fnc_NumeroConn(Ubicacion)), strConsulta, I, J - 1, strCadenaInsert, strCadenaUpdate, astrClaves, barAUX, EtiquetaInformativa, InsertarTextoLblFIC, NumLeidos, NumLecturas) Then blnLotesOk = False
                         I = J
                         strConsulta = ""
                     End If
@@ -465,9 +467,9 @@ Partial Public Class MantenimientoAccess
 
                 If strConsulta <> "" Then
                     strConsulta = "SELECT * FROM " & Tabla & " WHERE " & Left(strConsulta, strConsulta.Length - 3)
-                    ' Only the result of this final call is returned, since the results of the
-                    ' flushes inside the loop are not kept. With no records left over, or an empty
-                    ' Registros, the result is True.
+                    ' The result of this final call is combined with the results of the flushes
+                    ' inside the loop. With no records left over, or an empty Registros, this
+                    ' part counts as True.
                     blnResultado = fnc_EscribeRegistros(Tabla, Registros, Conexion(fnc_NumeroConn(Ubicacion)), strConsulta, I, J - 1, strCadenaInsert, strCadenaUpdate, astrClaves, barAUX, EtiquetaInformativa, InsertarTextoLblFIC, NumLeidos, NumLecturas)
                 Else
                     blnResultado = True
@@ -476,7 +478,7 @@ Partial Public Class MantenimientoAccess
                 dsConsulta.Dispose()
                 daEscritura.Dispose()
 
-                Return blnResultado
+                Return blnResultado AndAlso blnLotesOk
             End If
         Catch ex As Exception
             Dim BUCLEERRORES As Boolean = True

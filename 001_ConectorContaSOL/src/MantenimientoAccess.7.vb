@@ -407,8 +407,7 @@ Partial Public Class MantenimientoAccess
                 For Each DR In DatosInsertar.Rows
                     Claves = ""
                     ' The key columns come from DS, which was filled with AddWithKey. A table
-                    ' without a primary key leaves Claves empty, Left then throws, and the method
-                    ' returns False.
+                    ' without a primary key leaves Claves empty, and every row is inserted.
                     For Each dc As DataColumn In DS.Tables(0).PrimaryKey
                         Claves &= "[" & dc.ColumnName & "] = "
 
@@ -417,13 +416,13 @@ Partial Public Class MantenimientoAccess
                             ' apostrophes. Example: COD Int32 = 7 and SER String = "A" give "[COD]
                             ' = 7 AND [SER] = 'A' ".
                             Case "System.Int64", "System.Int32", "System.Integer", "System.Int16", "System.Long", "System.Byte", "System.Decimal", "System.Double", "System.Single"
-                                Claves &= DR.Item(dc.ColumnName).ToString
+                                Claves &= Convert.ToString(DR.Item(dc.ColumnName), Globalization.CultureInfo.InvariantCulture)
                             Case Else
                                 Claves &= "'" & DR.Item(dc.ColumnName).ToString.Replace("'", "''") & "'"
                         End Select
                         Claves &= " AND "
                     Next
-                    If DT.Select(Left(Claves, Len(Claves) - 4)).Count = 0 Then
+                    If Claves = "" OrElse DT.Select(Left(Claves, Len(Claves) - 4)).Count = 0 Then
                         ' En caso de que no le preguntamos si quiere Insertar o Actualizar.
                         DAUX.ImportRow(DR)
                     End If
@@ -450,6 +449,8 @@ Partial Public Class MantenimientoAccess
         Catch ex As Exception
             Debug.Print("fnc_MezclarRegistrosNuevos " & ex.ToString)
             prc_EscribirTraza(" Error fnc_MezclarRegistrosNuevos: " & Tabla & " " & ex.ToString)
+            fnc_CierraConexion(False)
+            MantenerConexion = False
             Return False
         End Try
         fnc_CierraConexion(False)
@@ -540,19 +541,19 @@ Partial Public Class MantenimientoAccess
                             Claves &= "[" & dc.ColumnName & "] = "
                             Select Case dc.DataType.FullName
                                 Case "System.Int64", "System.Int32", "System.Integer", "System.Int16", "System.Long", "System.Byte", "System.Decimal", "System.Double", "System.Single"
-                                    Claves &= DR.Item(dc.ColumnName).ToString
+                                    Claves &= Convert.ToString(DR.Item(dc.ColumnName), Globalization.CultureInfo.InvariantCulture)
                                 Case Else
                                     Claves &= "'" & DR.Item(dc.ColumnName).ToString.Replace("'", "''") & "'"
                             End Select
                             Claves &= " AND "
                         Next
-                        If DatosInsertar.Select(Left(Claves, Len(Claves) - 4)).Count = 0 Then
+                        If Claves = "" OrElse DatosInsertar.Select(Left(Claves, Len(Claves) - 4)).Count = 0 Then
                             DAUX.ImportRow(DR)
                         End If
                     Next
                 End If
 
-                Accion = fnc_InsertarRegistrosNuevos(Tabla, _
+                Accion = Accion And fnc_InsertarRegistrosNuevos(Tabla, _
                                                      DAUX, _
                                                      UbicacionDestino, _
                                                      UtilizarDAO, _
@@ -571,6 +572,8 @@ Partial Public Class MantenimientoAccess
         Catch ex As Exception
             Debug.Print("fnc_SobreescribirRegistrosNuevos " & ex.ToString)
             prc_EscribirTraza(" Error fnc_SobreescribirRegistrosNuevos: " & Tabla & " " & ex.ToString)
+            fnc_CierraConexion(False)
+            MantenerConexion = False
             Return False
         End Try
         fnc_CierraConexion(False)

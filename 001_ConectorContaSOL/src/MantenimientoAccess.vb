@@ -107,7 +107,9 @@ Partial Public Class MantenimientoAccess
 
         prc_CompruebaEjecucionTimer(fnc_NumeroConn(Fichero))
         If Conexion(fnc_NumeroConn(Fichero)) Is Nothing OrElse Not (V_EstadoConexion(fnc_NumeroConn(Fichero)) = ConnectionState.Open AndAlso Conexion(fnc_NumeroConn(Fichero)).DataSource.ToUpper = Fichero.ToUpper) Then
-            fnc_AbreConexionBBDD(Fichero)
+            If Not fnc_AbreConexionBBDD(Fichero) Then
+                Exit Sub
+            End If
         End If
         ' Restricting on the table name lists only the columns of Tabla.
         Dim lstColumnas As DataTable = Conexion(fnc_NumeroConn(Fichero)).GetOleDbSchemaTable(OleDbSchemaGuid.Columns, New Object() {Nothing, Nothing, Tabla, Nothing})
@@ -118,7 +120,7 @@ Partial Public Class MantenimientoAccess
             Select Case tipoColumna
                 Case OleDbType.SmallInt, OleDbType.Integer, OleDbType.UnsignedSmallInt, OleDbType.UnsignedInt, OleDbType.BigInt, OleDbType.UnsignedBigInt
                     ValorPorDefecto = 0
-                Case OleDbType.Currency, OleDbType.Decimal, OleDbType.Numeric, OleDbType.Double
+                Case OleDbType.Currency, OleDbType.Decimal, OleDbType.Numeric, OleDbType.Double, OleDbType.Single
                     ValorPorDefecto = 0D
                 Case OleDbType.Boolean
                     ValorPorDefecto = 0
@@ -412,6 +414,7 @@ Partial Public Class MantenimientoAccess
         ' closes both slots first.
         If Conexion(fnc_NumeroConn(Ubicacion)) Is Nothing OrElse V_EstadoConexion(fnc_NumeroConn(Ubicacion)) = ConnectionState.Closed OrElse Not Conexion(fnc_NumeroConn(Ubicacion)).DataSource.ToUpper = Ubicacion.ToUpper Then
             If Not fnc_AbreConexionBBDD(Ubicacion) Then
+                MantenerConexion = False
                 Return New Collection
             End If
         Else
@@ -419,7 +422,7 @@ Partial Public Class MantenimientoAccess
         End If
         TextoLOG("prc_LeerConfiguraciones " & str)
         Dim MiComando As OleDbCommand
-        Dim DR As OleDbDataReader
+        Dim DR As OleDbDataReader = Nothing
         Try
             col = New Collection
             MiComando = New OleDbCommand("SELECT * FROM F_CFG WHERE " & str & " ORDER BY CODCFG;", Conexion(fnc_NumeroConn(Ubicacion)))
@@ -448,6 +451,7 @@ Partial Public Class MantenimientoAccess
             Debug.Print("prc_LeerConfiguraciones(" & str.Left(30) & ")" & vbCrLf & ex.Message)
             col = New Collection
         Finally
+            If DR IsNot Nothing AndAlso Not DR.IsClosed Then DR.Close()
             fnc_CierraConexion()
             MantenerConexion = False
         End Try
@@ -466,6 +470,7 @@ Partial Public Class MantenimientoAccess
         prc_CompruebaEjecucionTimer(fnc_NumeroConn(Ubicacion))
         If Conexion(fnc_NumeroConn(Ubicacion)) Is Nothing OrElse V_EstadoConexion(fnc_NumeroConn(Ubicacion)) = ConnectionState.Closed OrElse Not Conexion(fnc_NumeroConn(Ubicacion)).DataSource.ToUpper = Ubicacion.ToUpper Then
             If Not fnc_AbreConexionBBDD(Ubicacion) Then
+                MantenerConexion = False
                 Return False
             End If
         Else

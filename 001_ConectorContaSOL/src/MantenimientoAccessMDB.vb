@@ -14,6 +14,8 @@ Public Class MantenimientoAccessMDB
   Private Shared EstoyEnApertura As Boolean = False
   Private Shared EstoyEnCierreCon As Boolean = False
   Private Shared MantenerConexion As Boolean = False
+  Private Shared ReadOnly BloqueoCierre As New Object
+  Private Shared ReintentandoCarga As Boolean = False
   ''' <summary>
   ''' Cached from StateChange. The open checks read this value instead of Conexion.State.
   ''' </summary>
@@ -178,15 +180,17 @@ Public Class MantenimientoAccessMDB
     timCierraConexion.Enabled = False
     ' An operation is running, so re-arm and try again after another interval instead of closing
     ' the connection under it.
-    If MantenerConexion Then
-      timCierraConexion.Enabled = True
-      Exit Sub
-    End If
-    Debug.Print("Cerrando con timer MDB")
-    ' Operations that start while this close runs wait in prc_CompruebaEjecucionTimer until the
-    ' state reads Closed.
-    EstoyEnCierreCon = True
-    fnc_CierraConexion()
+    SyncLock BloqueoCierre
+      If MantenerConexion Then
+        timCierraConexion.Enabled = True
+        Exit Sub
+      End If
+      Debug.Print("Cerrando con timer MDB")
+      ' Operations that start while this close runs wait in prc_CompruebaEjecucionTimer until the
+      ' state reads Closed.
+      EstoyEnCierreCon = True
+      fnc_CierraConexion(True)
+    End SyncLock
   End Sub
 
   ''' <summary>
@@ -195,7 +199,7 @@ Public Class MantenimientoAccessMDB
   ''' </summary>
   Public Shared Function fnc_ValorNuloDB(ByVal TipoDato As String) As Object
     Select Case TipoDato
-      Case "System.Int32", "System.Int16", "System.Integer", "System.Long", "System.Byte"
+      Case "System.Int32", "System.Int16", "System.Int64", "System.Integer", "System.Long", "System.Byte"
         Return 0
       Case "System.Decimal", "System.Double"
         Return 0D
@@ -241,10 +245,11 @@ Public Class MantenimientoAccessMDB
         Return TablaDev
       End If
     End If
+    Dim Leer As OleDb.OleDbDataReader = Nothing
+    Dim Command As OleDb.OleDbCommand = Nothing
     Try
       TablaDev = New Collection
-      Dim Leer As OleDb.OleDbDataReader
-      Dim Command As OleDb.OleDbCommand = New OleDb.OleDbCommand(Seleccion, Conexion)
+      Command = New OleDb.OleDbCommand(Seleccion, Conexion)
       Leer = Command.ExecuteReader()
       If Leer.HasRows Then
         Do While Leer.Read = True
@@ -258,7 +263,7 @@ Public Class MantenimientoAccessMDB
 
             If IndiceTabla <> "" Then
               If Leer.GetName(i) = IndiceTabla Then
-                VarIndice = Leer(i)
+                VarIndice = Leer(i).ToString
               End If
             End If
 
@@ -291,13 +296,21 @@ Public Class MantenimientoAccessMDB
       Leer.Close()
       Leer.Dispose()
       GC.Collect()
-    Catch ex As InvalidOperationException
-      ' Retries the whole call, reopening if needed, and returns that result.
-      TablaDev = CargaTabla(Seleccion, Ubicacion, IndiceTabla, DevolverNulos)
+    Catch ex As InvalidOperationException When Not ReintentandoCarga
+      ' Retries the whole call once, reopening if needed, and returns that result.
+      If Leer IsNot Nothing Then Leer.Close()
+      ReintentandoCarga = True
+      Try
+        TablaDev = CargaTabla(Seleccion, Ubicacion, IndiceTabla, DevolverNulos)
+      Finally
+        ReintentandoCarga = False
+      End Try
       Return TablaDev
     Catch ex As Exception
       TablaDev = New Collection
     Finally
+      If Leer IsNot Nothing Then Leer.Close()
+      If Command IsNot Nothing Then Command.Dispose()
       ' This close is not forced, so the connection normally stays open until the idle timer
       ' expires.
       fnc_CierraConexion()
@@ -458,7 +471,7 @@ Public Class MantenimientoAccessMDB
         ' value, dates go through FormatoSQL, and anything else becomes quoted text with
         ' apostrophes doubled.
         If TypeOf Campos(i + 1) Is Integer Or TypeOf Campos(i + 1) Is Long Or TypeOf Campos(i + 1) Is Short Or TypeOf Campos(i + 1) Is UInteger Or TypeOf Campos(i + 1) Is ULong Or TypeOf Campos(i + 1) Is UShort Or TypeOf Campos(i + 1) Is Double Then
-          Sql = Sql & Campos(i).ToString & "=" & Campos(i + 1).ToString & " AND "
+          Sql = Sql & Campos(i).ToString & "=" & Convert.ToString(Campos(i + 1), System.Globalization.CultureInfo.InvariantCulture) & " AND "
         ElseIf TypeOf Campos(i + 1) Is [Enum] Then
           Sql = Sql & Campos(i).ToString & "=" & CInt(Campos(i + 1)).ToString & " AND "
         ElseIf TypeOf Campos(i + 1) Is DateTime Or TypeOf Campos(i + 1) Is Date Then
@@ -604,6 +617,9 @@ Public Class MantenimientoAccessMDB
   Private Shared Sub prc_CompruebaEjecucionTimer()
     Static V_CompruebaEjecucionTimer As Integer
     V_CompruebaEjecucionTimer += 1
+    ' Waits for a close that the timer tick is running.
+    SyncLock BloqueoCierre
+    End SyncLock
     ' Waits at most 3000 ms for the timer's close, pumping messages meanwhile, then clears the
     ' flag whether or not the close finished.
     If EstoyEnCierreCon Then

@@ -111,12 +111,11 @@ Partial Public Class MantenimientoSQLServer
 
             Dim lista As DataTable = Conexion.GetSchema("tables")
 
-            'PK de la tabla, para mejorar la busqueda  
-            lista.PrimaryKey = New DataColumn() {lista.Columns("TABLE_NAME")}
-            ' Rows.Find searches the TABLE_NAME key, which is case-insensitive under the DataTable
-            ' default.
-            Dim fila As DataRow = lista.Rows.Find(NombreTabla)
-            Return (fila IsNot Nothing)
+            ' The TABLE_NAME comparison ignores case, as the DataTable default does.
+            For Each fila As DataRow In lista.Rows
+                If String.Compare(CStr(fila("TABLE_NAME")), NombreTabla, True) = 0 Then Return True
+            Next
+            Return False
 
         Catch ex As Exception
             Return False
@@ -152,13 +151,17 @@ Partial Public Class MantenimientoSQLServer
             Dim lista As DataTable = Conexion.GetSchema("tables")
 
             'PK de la tabla, para mejorar la busqueda  
-            lista.PrimaryKey = New DataColumn() {lista.Columns("TABLE_NAME")}
+            Try
+                lista.PrimaryKey = New DataColumn() {lista.Columns("TABLE_NAME")}
+            Catch exClave As Exception
+                lista.PrimaryKey = New DataColumn() {lista.Columns("TABLE_SCHEMA"), lista.Columns("TABLE_NAME")}
+            End Try
             ' The table is returned with TABLE_NAME as its key, so callers can use Rows.Find on
-            ' it.
+            ' it. When a name repeats across schemas the key is TABLE_SCHEMA plus TABLE_NAME.
             Return (lista)
 
         Catch ex As Exception
-            ' A key violation or a schema error returns an empty table, not Nothing.
+            ' A schema error returns an empty table, not Nothing.
             Return New DataTable
         Finally
             fnc_CierraConexion(False)
@@ -170,6 +173,8 @@ Partial Public Class MantenimientoSQLServer
 #End Region
 
 #Region "Consultar"
+
+    Private Shared ReintentandoLeerRegSelFicha As Boolean
 
     Public Shared Function LeerRegSelFicha(ByVal Seleccion As String, ByVal Ubicacion As String) As Collection
 
@@ -200,8 +205,9 @@ Partial Public Class MantenimientoSQLServer
 
         If V_ActivarLOG Then Debug.Print("LeerRegSelFicha " & Seleccion)
 
+        Dim Registro As SqlClient.SqlDataReader = Nothing
         Try
-            Dim Registro As SqlClient.SqlDataReader = Comando.ExecuteReader
+            Registro = Comando.ExecuteReader
 
             With Registro
 
@@ -264,12 +270,19 @@ Partial Public Class MantenimientoSQLServer
                 .Dispose()
             End With
 
-        Catch ex As InvalidOperationException
-            ' An InvalidOperationException re-runs the whole read with the same arguments. The
-            ' nested call opens and closes its own connection, and then this call's Finally still
-            ' runs.
-            LeerRegSelFicha = LeerRegSelFicha(Seleccion, Ubicacion)
+        Catch ex As InvalidOperationException When Not ReintentandoLeerRegSelFicha
+            ' An InvalidOperationException re-runs the whole read once with the same arguments;
+            ' a second one returns an empty collection. The nested call opens and closes its own
+            ' connection, and then this call's Finally still runs.
+            If Registro IsNot Nothing AndAlso Not Registro.IsClosed Then Registro.Close()
+            ReintentandoLeerRegSelFicha = True
+            Try
+                LeerRegSelFicha = LeerRegSelFicha(Seleccion, Ubicacion)
+            Finally
+                ReintentandoLeerRegSelFicha = False
+            End Try
         Catch ex As Exception
+            If Registro IsNot Nothing AndAlso Not Registro.IsClosed Then Registro.Close()
             LeerRegSelFicha = New Collection
         Finally
             fnc_CierraConexion(False)
@@ -397,6 +410,7 @@ fnc_ValorCampoTabla_Error:
                 End If
 
             Case Else
+                If IsDBNull(Registro.Item(Ncampo)) Then Return ""
                 Return Registro.Item(CampoSubTablaLeftJoin)
         End Select
 

@@ -79,10 +79,15 @@ Partial Public Class MantenimientoSQLServer
                 wvHayAlias = Seleccion.Substring(k, l - k + 1)
             End If
 
+            n = -1
             Do
                 'Sacar ON
                 i = l + 1
-                i = Seleccion.IndexOf(" ON ", i)
+                If n = -1 Then
+                    i = Seleccion.IndexOf(" ON ", i)
+                Else
+                    i = n
+                End If
                 If i = -1 Then
                     ' The message appears only when Programando.ini exists in appPath(False).
                     ' Either way parsing continues.
@@ -108,12 +113,18 @@ Partial Public Class MantenimientoSQLServer
                 ' after the next dot belongs to the right-hand one.
                 wviCamposWHERE = Trim(Seleccion.Substring(i + 1, n - i - 1))
                 k = Seleccion.IndexOf(".", n + 1) + 1
-                l = Expreg1.Match(Seleccion, k).Index - 1
-                wviCamposSeleccion = Seleccion.Substring(k, l - k + 1)
+                If k = 0 OrElse Seleccion.Substring(n + 1, k - n - 2).Trim().Contains(" ") Then
+                    ' The right-hand side is a literal, so the position stays just after "=".
+                    l = n
+                    wviCamposSeleccion = ""
+                Else
+                    l = Expreg1.Match(Seleccion, k).Index - 1
+                    wviCamposSeleccion = Seleccion.Substring(k, l - k + 1)
+                End If
 
                 ' Only ON conditions whose left-hand table is the main table are recorded.
                 ' Conditions between two subtables are ignored.
-                If wviTablaBuscar = TablaPpal.Substring(2) Then
+                If wviTablaBuscar = TablaPpal.Substring(2) AndAlso wviCamposSeleccion <> "" Then
                     If wvHayAlias = "" Then
                         wviClaveSubTabla = wviTabla.Substring(2)
                     Else
@@ -141,8 +152,10 @@ Partial Public Class MantenimientoSQLServer
                         WizQuery2 = WizQuery("CAMPOS_SUBTABLA")
                     End If
 
-                    WizQuery2.Add(wviCamposWHERE, "CAMPOTABLAPPAL")
-                    WizQuery2.Add(wviCamposSeleccion, "CAMPOSUBTABLA")
+                    If Not WizQuery2.Contains("CAMPOTABLAPPAL") Then
+                        WizQuery2.Add(wviCamposWHERE, "CAMPOTABLAPPAL")
+                        WizQuery2.Add(wviCamposSeleccion, "CAMPOSUBTABLA")
+                    End If
 
 
                 End If
@@ -272,8 +285,8 @@ Partial Public Class MantenimientoSQLServer
                                 wviCaracter = " "
                             End If
                             If wviCaracter = " " Or wviCaracter = "," Or wviCaracter = "." Then
-                                m = Expreg2.Match(wvCamposSelect, i + wvtxtCampos.Length).Index
-                                wviCaracter = wvCamposSelect.Substring(m, 1)
+                                m = Expreg2.Match(wvCamposSelect & " ", i + wvtxtCampos.Length).Index
+                                wviCaracter = (wvCamposSelect & " ").Substring(m, 1)
                                 If wviCaracter = " " Or wviCaracter = "," Then
                                     wviEstaBuscando = True
                                 Else
@@ -344,9 +357,11 @@ Partial Public Class MantenimientoSQLServer
         Next
     End Sub
 
+    Private Shared ReintentandoLectura As Boolean
+
     'Devuelve un registrp con la estrutura de la tabla pasada
     Public Shared Function LeerRegistroNuevo(Tabla As String, Ubicacion As String, ParamArray Campos() As Object) As Collection
-        ' Kept True while this read runs. The Finally block always sets it back to False.
+        ' Kept True while this read runs. The Finally block, or an early return, sets it back to False.
         MantenerConexion = True
         Dim Seleccion As String = ""
         Dim SQLDATAREADER As SqlDataReader
@@ -360,6 +375,7 @@ Partial Public Class MantenimientoSQLServer
         wRegistro = New Collection
         ' With no pairs the result is an empty collection and the connection is not touched.
         If Campos.Length = 0 Then
+            MantenerConexion = False
             Return wRegistro
         End If
         ' An open connection already on the requested database, compared case-insensitively, is
@@ -373,6 +389,7 @@ Partial Public Class MantenimientoSQLServer
         End If
         If LeeCampo Then
             If Not fnc_AbreConexionBBDD(Ubicacion, 1) Then
+                MantenerConexion = False
                 Return New Collection
             End If
         End If
@@ -388,7 +405,7 @@ Partial Public Class MantenimientoSQLServer
                                Or TypeOf (Campos(i + 1)) Is Short Or TypeOf (Campos(i + 1)) Is UInteger _
                                Or TypeOf (Campos(i + 1)) Is ULong Or TypeOf (Campos(i + 1)) Is UShort _
                                Or TypeOf (Campos(i + 1)) Is Double Then
-                    Seleccion = Seleccion & Campos(i).ToString & "=" & Campos(i + 1).ToString & " AND "
+                    Seleccion = Seleccion & Campos(i).ToString & "=" & Convert.ToString(Campos(i + 1), System.Globalization.CultureInfo.InvariantCulture) & " AND "
                 ElseIf TypeOf (Campos(i + 1)) Is [Enum] Then
                     ' Enums are compared by their integer value.
                     Seleccion = Seleccion & Campos(i).ToString & "=" & CInt(Campos(i + 1)).ToString & " AND "
@@ -407,6 +424,7 @@ Partial Public Class MantenimientoSQLServer
             ' "a=1 ".
             Seleccion = "SELECT * FROM " & Tabla & " WHERE " & Seleccion.Left(Len(Seleccion) - 4) & ";"
             wCmd = New SqlCommand(Seleccion, Conexion)
+            If EnTransaccion Then wCmd.Transaction = ActualTransaccion
             wCmd.Parameters.AddRange(wParametros.ToArray)
             SQLDATAREADER = wCmd.ExecuteReader
             If SQLDATAREADER.HasRows Then
@@ -435,9 +453,18 @@ Partial Public Class MantenimientoSQLServer
             SQLDATAREADER.Dispose()
 
         Catch exInvalidOperation As System.InvalidOperationException
-            ' Retries the whole read with the same arguments. The inner call's Finally closes the
+            ' Retries the whole read once with the same arguments. The inner call's Finally closes the
             ' connection and clears MantenerConexion before this call's Finally runs again.
-            wRegistro = LeerRegistroNuevo(Tabla, Ubicacion, Campos)
+            If ReintentandoLectura Then
+                wRegistro = New Collection
+            Else
+                ReintentandoLectura = True
+                Try
+                    wRegistro = LeerRegistroNuevo(Tabla, Ubicacion, Campos)
+                Finally
+                    ReintentandoLectura = False
+                End Try
+            End If
 
         Catch ex As Exception
             ' An empty collection therefore means no row matched, the connection could not be

@@ -66,6 +66,7 @@ Partial Public Class MantenimientoSQLServer
         Dim NumCamposEnRegistro As Integer = 0
         Dim NumErrObject As Integer = 0
         Dim GrabadoOK As Boolean
+        Static ReintentoEscritura As Boolean
 
         ' Filled by the check below with alternating entries: field name at even positions and its
         ' value at the next one.
@@ -109,11 +110,11 @@ Partial Public Class MantenimientoSQLServer
         For i As Integer = 0 To vFiltro.Length - 1 Step 2
 
             If TypeOf vFiltro(i + 1) Is Integer Or TypeOf vFiltro(i + 1) Is Long Or TypeOf vFiltro(i + 1) Is Short Or TypeOf vFiltro(i + 1) Is UInteger Or TypeOf vFiltro(i + 1) Is ULong Or TypeOf vFiltro(i + 1) Is UShort Or TypeOf vFiltro(i + 1) Is Double Then
-                QueryWhere = QueryWhere & vFiltro(i).ToString & "=" & vFiltro(i + 1).ToString & " AND "
+                QueryWhere = QueryWhere & vFiltro(i).ToString & "=" & Convert.ToString(vFiltro(i + 1), System.Globalization.CultureInfo.InvariantCulture) & " AND "
                 ' This is true for every pair except the last, so QueryWhereB filters on all keys
                 ' but the final one. With 3 pairs (length 6) it takes i = 0 and 2 and skips i = 4.
                 If (i - (vFiltro.Length - 1) + 1) < 0 Then
-                    QueryWhereB = QueryWhereB & vFiltro(i).ToString & "=" & vFiltro(i + 1).ToString & " AND "
+                    QueryWhereB = QueryWhereB & vFiltro(i).ToString & "=" & Convert.ToString(vFiltro(i + 1), System.Globalization.CultureInfo.InvariantCulture) & " AND "
                 End If
             Else
                 If TypeOf vFiltro(i + 1) Is [Enum] Then
@@ -154,9 +155,19 @@ Partial Public Class MantenimientoSQLServer
 
         rst.Fill(DS_Txt, Tabla)
 
-        ' A failed read repeats the whole call with the same arguments.
+        ' A failed read repeats the whole call once with the same arguments. A second failure
+        ' ends it without writing.
         If Err.Number <> 0 Then
-            Return EscribirRegistroNuevo(Tabla, Registro, Accion, Ubicacion, CodAut, NomCampo, ValCampo, NomCampo2, ValCampo2, NomCampo3, ValCampo3, NomCampo4, ValCampo4, NomCampo5, ValCampo5, NomCampo6, ValCampo6)
+            If Not ReintentoEscritura Then
+                ReintentoEscritura = True
+                EscribirRegistroNuevo = EscribirRegistroNuevo(Tabla, Registro, Accion, Ubicacion, CodAut, NomCampo, ValCampo, NomCampo2, ValCampo2, NomCampo3, ValCampo3, NomCampo4, ValCampo4, NomCampo5, ValCampo5, NomCampo6, ValCampo6)
+                ReintentoEscritura = False
+                Return EscribirRegistroNuevo
+            End If
+            DS_Txt.Dispose()
+            fnc_CierraConexion(False)
+            MantenerConexion = False
+            Return False
         End If
 
         If Accion = 1 Then
@@ -492,7 +503,7 @@ Partial Public Class MantenimientoSQLServer
 
     ' Función que borra los registros de una "Tabla" que cumplen los filtros.
     ' Devuelve si se ha podido realizar (True) o no (False)
-    ' Si la operación no es válida, se reintenta.
+    ' Si la operación no es válida, devuelve False.
     Public Shared Function BorrarRegistroNuevo(ByVal Tabla As String, ByVal Ubicacion As String, ParamArray Campos() As Object) As Boolean
         ' Deletes every row that matches all the name/value pairs in Campos, not just one.
         MantenerConexion = True
@@ -539,7 +550,7 @@ Partial Public Class MantenimientoSQLServer
                 For i As Integer = 0 To Campos.Length - 1 Step 2
 
                     If TypeOf Campos(i + 1) Is Integer Or TypeOf Campos(i + 1) Is Long Or TypeOf Campos(i + 1) Is Short Or TypeOf Campos(i + 1) Is UInteger Or TypeOf Campos(i + 1) Is ULong Or TypeOf Campos(i + 1) Is UShort Or TypeOf Campos(i + 1) Is Double Then
-                        QueryWhere = QueryWhere & Campos(i).ToString & " = " & Campos(i + 1).ToString & " AND "
+                        QueryWhere = QueryWhere & Campos(i).ToString & " = " & Convert.ToString(Campos(i + 1), System.Globalization.CultureInfo.InvariantCulture) & " AND "
                     Else
 
                         If TypeOf Campos(i + 1) Is [Enum] Then
@@ -580,9 +591,8 @@ Partial Public Class MantenimientoSQLServer
                 Return True
 
             Catch ex As System.InvalidOperationException
-                ' The retry runs before this call's Finally, so the inner call closes the
-                ' connection first and this one closes it again.
-                Return BorrarRegistroNuevo(Tabla, Ubicacion, Campos)
+                ' An invalid operation ends the call; Finally closes the connection.
+                Return False
             Catch ex2 As System.Exception
                 Return False
             Finally

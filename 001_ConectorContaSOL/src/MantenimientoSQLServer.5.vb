@@ -3,6 +3,8 @@ Imports System.IO
 
 Partial Public Class MantenimientoSQLServer
 
+    Private Shared ReintentandoSobreescritura As Boolean
+
     Public Shared Function EscribirRegistrosNuevos(ByVal Delete As String, ByVal Tabla As String, ByVal Registro As Collection, ByVal Ubicacion As String, ByVal EtiquetaInformativa As String, ByVal InsertarTextoLblFIC As Mantenimiento.Set_lblFICTextCallback) As Boolean
         Dim Adaptador As SqlDataAdapter
         Dim Registros As DataSet
@@ -115,6 +117,7 @@ Partial Public Class MantenimientoSQLServer
                     Progresivo = Progresivo + 1
                 Next
 
+                Err.Clear()
                 Dim Copia As New DataTable
                 Copia = Registros.Tables(0).Copy
                 Copia.TableName = Tabla
@@ -201,6 +204,7 @@ Partial Public Class MantenimientoSQLServer
             SQL = "SELECT * FROM " & Tabla & " WHERE 0=NULL;"
             Datos = New DataSet
             Adaptador = New SqlDataAdapter(SQL, Conexion)
+            If EnTransaccion Then Adaptador.SelectCommand.Transaction = ActualTransaccion
             ' AddWithKey loads the primary key from the schema. Without it PrimaryKey is empty,
             ' and the check below would report that the table has no keys.
             Adaptador.MissingSchemaAction = MissingSchemaAction.AddWithKey
@@ -230,7 +234,7 @@ Partial Public Class MantenimientoSQLServer
                 ' Codes are 1 for numeric, 2 for date and 0 for anything else. TiposCampos stays
                 ' parallel to NombresClaves, one entry per key column, in key order.
                 Select Case TipoX
-                    Case "System.Int32", "System.Integer", "System.Int16", "System.Long", "System.Byte", "System.Decimal", "System.Double", "System.Single"
+                    Case "System.Int32", "System.Integer", "System.Int16", "System.Int64", "System.Long", "System.Byte", "System.Decimal", "System.Double", "System.Single"
                         TiposCampos(Cnt) = 1
                     Case "System.DateTime"
                         TiposCampos(Cnt) = 2
@@ -259,6 +263,7 @@ Partial Public Class MantenimientoSQLServer
             RegistroActual = 1
 
             Dim bRes As Boolean
+            Dim bLotes As Boolean = True
 
             SQLUPD = ""
             ' Each record adds one bracketed key group, for example ([Id] = 5 AND [Serie] = 'A')
@@ -268,7 +273,7 @@ Partial Public Class MantenimientoSQLServer
                 For Each Columna As DataColumn In Datos.Tables(0).PrimaryKey
                     If CType(INV, Collection).Contains(Columna.ColumnName) Then
                         Select Case Columna.DataType.FullName
-                            Case "System.Int32", "System.Integer", "System.Int16", "System.Long", "System.Byte", "System.Decimal", "System.Double", "System.Single"
+                            Case "System.Int32", "System.Integer", "System.Int16", "System.Int64", "System.Long", "System.Byte", "System.Decimal", "System.Double", "System.Single"
                                 ' Invariant culture keeps "." as the decimal separator in any
                                 ' locale, so 3,5 becomes 3.5. A key value that cannot be converted
                                 ' raises an error that ends in the general Catch.
@@ -295,14 +300,14 @@ Partial Public Class MantenimientoSQLServer
                 If RegistroActual Mod 100 = 0 Then
                     ' Length - 3 removes the trailing "OR ".
                     SQLUPD = "SELECT * FROM " & Tabla & " WHERE " & Left(SQLUPD, SQLUPD.Length - 3)
-                    fnc_EscribeRegistros(Tabla, Registros, Conexion, SQLUPD, RegistroInicial, RegistroActual - 1, SQLINS, UpDatos, NombresClaves,
-                                         TiposCampos, barAUX, EtiquetaInformativa, InsertarTextoLblFIC, FilasActuales, FilasTotales)
+                    bLotes = fnc_EscribeRegistros(Tabla, Registros, Conexion, SQLUPD, RegistroInicial, RegistroActual - 1, SQLINS, UpDatos, NombresClaves,
+                                         TiposCampos, barAUX, EtiquetaInformativa, InsertarTextoLblFIC, FilasActuales, FilasTotales) And bLotes
                     RegistroInicial = RegistroActual
                     SQLUPD = ""
                 End If
             Next
 
-            ' This sends the last partial batch. Only this call's result sets the return value.
+            ' This sends the last partial batch. The return value is False if any batch failed.
             If SQLUPD <> "" Then
                 SQLUPD = "SELECT * FROM " & Tabla & " WHERE " & Left(SQLUPD, SQLUPD.Length - 3)
                 bRes = fnc_EscribeRegistros(Tabla, Registros, Conexion, SQLUPD, RegistroInicial, RegistroActual - 1, SQLINS, UpDatos, NombresClaves,
@@ -310,15 +315,21 @@ Partial Public Class MantenimientoSQLServer
             Else
                 bRes = True
             End If
+            bRes = bRes And bLotes
 
             Datos.Dispose()
             Adaptador.Dispose()
 
             Return bRes
-        Catch ex As InvalidOperationException
-            ' This repeats the whole call with the same arguments. This call's Finally runs after
+        Catch ex As InvalidOperationException When Not ReintentandoSobreescritura
+            ' This repeats the whole call once with the same arguments. This call's Finally runs after
             ' the repeated call returns.
-            Return EscribirRegistrosNuevosSobreescribiendo(Tabla, Registros, Ubicacion, barAUX, EtiquetaInformativa, InsertarTextoLblFIC, Campos)
+            ReintentandoSobreescritura = True
+            Try
+                Return EscribirRegistrosNuevosSobreescribiendo(Tabla, Registros, Ubicacion, barAUX, EtiquetaInformativa, InsertarTextoLblFIC, Campos)
+            Finally
+                ReintentandoSobreescritura = False
+            End Try
         Catch ex As Exception
             If File.Exists(appPath(False) & "\Programando.ini") Then msgTexto("Error al grabar:" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "", False, "", False, Nothing, False, False, Nothing, False, False, Nothing, False, False, Nothing, False)
             Return False

@@ -22,6 +22,7 @@ Partial Public Class MantenimientoSQLServer
         Dim daTabla As New SqlDataAdapter
         Dim dsTabla As New DataSet
         Dim AbiertaAntes As Boolean = True
+        Static ReintentoBorrado As Boolean
 
         'Si hay alguna conexión abierta y es la misma de la que se desea comprobar su tabla no la abro y cierro 
         If Conexion IsNot Nothing AndAlso V_EstadoConexion <> ConnectionState.Closed AndAlso
@@ -58,7 +59,13 @@ Partial Public Class MantenimientoSQLServer
             'A veces da el siguiente error, pero es correcto, no se borra (pq no existen los registros), y va bien al intentarlo de nuevo
             'ERROR: No se pudieron actualizar todos o parte de los registros, o se estaba utilizando una función de fila en lugar de una función de tabla. 
             'Comunique el problema al soporte técnico con toda la información que tenga sobre la situación.
-            Return BorrarRegSel(Seleccion, Ubicacion)
+            If ReintentoBorrado Then Return False
+            ReintentoBorrado = True
+            Try
+                Return BorrarRegSel(Seleccion, Ubicacion)
+            Finally
+                ReintentoBorrado = False
+            End Try
         Catch ex As Exception
             Return False
         Finally
@@ -140,6 +147,7 @@ Partial Public Class MantenimientoSQLServer
             'Se borran los registros de la selección antes de escribirlos de nuevo.
             TBD = Conexion.CreateCommand()
             TBD.CommandText = Replace(Seleccion, "SELECT *", "DELETE", 1)
+            If EnTransaccion Then TBD.Transaction = ActualTransaccion
             borrados = TBD.ExecuteNonQuery()
 
             dsTabla = New DataSet
@@ -175,7 +183,7 @@ Partial Public Class MantenimientoSQLServer
                             Case 0 'Para alfanumericos
                                 auxStr &= Claves(cont) & " = '" & Replace(Reg.Item(Claves(cont)) & "", "'", "''") & "' AND "
                             Case 1 'Para Numericos 
-                                auxStr &= Claves(cont) & " = " & Reg.Item(Claves(cont)) & " AND "
+                                auxStr &= Claves(cont) & " = " & Convert.ToString(Reg.Item(Claves(cont)), System.Globalization.CultureInfo.InvariantCulture) & " AND "
                             Case 2 'Para fechas. 
                                 auxStr &= Claves(cont) & " = " & StringExtensions.FormatoSQL(CDate(Reg.Item(Claves(cont))), True) & " AND "
                         End Select
@@ -210,7 +218,7 @@ Partial Public Class MantenimientoSQLServer
             Dim tabTrabajo As New DataTable
             tabTrabajo = dsTabla.Tables(0).Copy
             tabTrabajo.TableName = Tabla
-            Dim sBKCCursos As SqlBulkCopy = New SqlBulkCopy(Conexion)
+            Dim sBKCCursos As SqlBulkCopy = New SqlBulkCopy(Conexion, SqlBulkCopyOptions.Default, If(EnTransaccion, ActualTransaccion, Nothing))
             sBKCCursos.DestinationTableName = Tabla
             sBKCCursos.BulkCopyTimeout = 0
             For Each columnTrabajo As DataColumn In dsTabla.Tables(0).Columns
@@ -246,7 +254,7 @@ Partial Public Class MantenimientoSQLServer
                TypeOf Reg(Campos(i)) Is Short Or TypeOf Reg(Campos(i)) Is UInteger Or
                TypeOf Reg(Campos(i)) Is ULong Or TypeOf Reg(Campos(i)) Is UShort Or
                TypeOf Reg(Campos(i)) Is Double Then
-                WhereSQL &= Campos(i).ToString & "=" & Reg(Campos(i)).ToString & " AND "
+                WhereSQL &= Campos(i).ToString & "=" & Convert.ToString(Reg(Campos(i)), System.Globalization.CultureInfo.InvariantCulture) & " AND "
             ElseIf TypeOf Reg(Campos(i)) Is [Enum] Then
                 WhereSQL &= Campos(i).ToString & "=" & CType(Reg(Campos(i)), Integer).ToString & " AND "
             ElseIf TypeOf Reg(Campos(i)) Is DateTime Or TypeOf Reg(Campos(i)) Is Date Then
@@ -288,7 +296,9 @@ Partial Public Class MantenimientoSQLServer
                 Return SqlDbType.SmallInt
             Case "system.int64", "system.long", "system.bigint", "int64", "long", "bigint"
                 Return SqlDbType.BigInt
-            Case "system.byte", "byte", "binary"
+            Case "system.byte", "byte"
+                Return SqlDbType.TinyInt
+            Case "binary"
                 Return SqlDbType.Binary
             Case "system.decimal", "decimal"
                 Return SqlDbType.Decimal
@@ -296,7 +306,9 @@ Partial Public Class MantenimientoSQLServer
                 Return SqlDbType.Float
             Case "system.single", "single", "real"
                 Return SqlDbType.Real
-            Case "system.datetime", "datetime", "date", "smalldatetime"
+            Case "system.datetime", "datetime", "smalldatetime"
+                Return SqlDbType.DateTime
+            Case "date"
                 Return SqlDbType.Date
             Case "system.string", "string", "varchar", "text"
                 If MaxLength = 0 Then Return SqlDbType.Text
@@ -318,6 +330,7 @@ Partial Public Class MantenimientoSQLServer
 
         Dim TBD As New SqlCommand
         Dim AbiertaAntes As Boolean = True
+        Static ReintentoEjecuta As Boolean
         'Si hay alguna conexión abierta y es la misma de la que se desea comprobar su tabla no la abro y cierro 
         If Conexion IsNot Nothing AndAlso V_EstadoConexion <> ConnectionState.Closed AndAlso
             Conexion.Database.ToUpper = Ubicacion.ToUpper() Then
@@ -351,7 +364,14 @@ Partial Public Class MantenimientoSQLServer
             'A veces da el siguiente error, pero es correcto, no se borra (prq no existe los registros), y va bien al intentarlo de nuevo
             'ERROR: No se pudieron actualizar todos o parte de los registros, o se estaba utilizando una función de fila en lugar de una función de tabla. 
             'Comunique el problema al soporte técnico con toda la información que tenga sobre la situación.
-            Ejecuta = Ejecuta(Seleccion, Ubicacion)
+            If Not ReintentoEjecuta Then
+                ReintentoEjecuta = True
+                Try
+                    Ejecuta = Ejecuta(Seleccion, Ubicacion)
+                Finally
+                    ReintentoEjecuta = False
+                End Try
+            End If
         Catch ex As Exception
 
             If System.IO.File.Exists(appPath(False) & "\Programando.ini") Then
@@ -391,7 +411,7 @@ Partial Public Class MantenimientoSQLServer
                     ParteSET = aSentencia(i) & " " 'Es un update
                     i += 1
                     While i < aSentencia.Length
-                        Select Case aSentencia(i)
+                        Select Case aSentencia(i).ToUpper
                             Case "LEFT", "RIGHT", "INNER", "CROSS", "JOIN", "FROM", "WHERE", "ORDER"
                                 i -= 1
                                 Exit While
@@ -405,7 +425,7 @@ Partial Public Class MantenimientoSQLServer
                     ParteJOIN = aSentencia(i) & " "
                     i += 1
                     While i < aSentencia.Length
-                        Select Case aSentencia(i)
+                        Select Case aSentencia(i).ToUpper
                             Case "WHERE", "ORDER", "SET"
                                 i -= 1
                                 Exit While
@@ -419,7 +439,7 @@ Partial Public Class MantenimientoSQLServer
                     ParteWHERE = aSentencia(i) & " "
                     i += 1
                     While i < aSentencia.Length
-                        Select Case aSentencia(i)
+                        Select Case aSentencia(i).ToUpper
                             Case "ORDER"
                                 i -= 1
                                 Exit While

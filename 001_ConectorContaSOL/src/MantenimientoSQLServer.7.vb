@@ -71,6 +71,7 @@ Partial Public Class MantenimientoSQLServer
         Dim NuevoReg As Boolean = True
         Dim SQL As String
         Dim DebeCerrarConexion As Boolean = True
+        Dim Fallo As Boolean = False
 
         MantenerConexion = True
 
@@ -84,17 +85,17 @@ Partial Public Class MantenimientoSQLServer
             End If
         End If
 
-        ' From here on an error is only printed and execution resumes at the next statement, so
-        ' the function still reaches Resultado = True when a step before it failed.
+        ' From here on an error is printed and execution resumes at the next statement, and
+        ' the function returns False when a step before it failed.
         On Error GoTo Err_Rtn
 
         ' A Collection item cannot be replaced, so a DBNull value is removed and added again as 0
         ' under the same key.
-        If IsDBNull(Registro.Item("DEPAPU")) Then
+        If Registro.Contains("DEPAPU") AndAlso IsDBNull(Registro.Item("DEPAPU")) Then
             Registro.Remove("DEPAPU")
             Registro.Add(0, "DEPAPU")
         End If
-        If IsDBNull(Registro.Item("SUBAPU")) Then
+        If Registro.Contains("SUBAPU") AndAlso IsDBNull(Registro.Item("SUBAPU")) Then
             Registro.Remove("SUBAPU")
             Registro.Add(0, "SUBAPU")
         End If
@@ -108,6 +109,7 @@ Partial Public Class MantenimientoSQLServer
                 SQL = "SELECT * FROM F_APU WHERE DIAAPU=@DIAAPU AND FECAPU = " & CDate(Registro.Item("FECAPU")).FormatoSQL(True) & " AND ASIAPU = @ASIAPU ORDER BY ORDAPU;"
 
                 Adaptador = New SqlClient.SqlDataAdapter(SQL, Conexion)
+                If EnTransaccion Then Adaptador.SelectCommand.Transaction = ActualTransaccion
                 Adaptador.SelectCommand.Parameters.AddWithValue("@DIAAPU", Registro.Item("DIAAPU"))
                 Adaptador.SelectCommand.Parameters.AddWithValue("@ASIAPU", Registro.Item("ASIAPU"))
                 Comando = New SqlCommandBuilder(Adaptador)
@@ -118,9 +120,10 @@ Partial Public Class MantenimientoSQLServer
 
                 If Orden = 0 Then
                     If Tabla.Rows.Count > 0 Then
-                        Registro.Remove("ORDAPU")
+                        If Registro.Contains("ORDAPU") Then Registro.Remove("ORDAPU")
                         Registro.Add(Tabla.Rows(Tabla.Rows.Count - 1).Item("ORDAPU") + 1, "ORDAPU")
                     Else
+                        If Registro.Contains("ORDAPU") Then Registro.Remove("ORDAPU")
                         Registro.Add(1, "ORDAPU")
                     End If
                 End If
@@ -133,6 +136,7 @@ Partial Public Class MantenimientoSQLServer
             Case VariablesGenerales.eAcciones.Modificar
                 SQL = "SELECT * FROM F_APU WHERE DIAAPU=@DIAAPU AND FECAPU = " & CDate(Registro.Item("FECAPU")).FormatoSQL(True) & " AND ASIAPU = @ASIAPU AND ORDAPU = @ORDAPU ORDER BY ORDAPU;"
                 Adaptador = New SqlClient.SqlDataAdapter(SQL, Conexion)
+                If EnTransaccion Then Adaptador.SelectCommand.Transaction = ActualTransaccion
                 Adaptador.SelectCommand.Parameters.AddWithValue("@DIAAPU", Registro.Item("DIAAPU"))
                 Adaptador.SelectCommand.Parameters.AddWithValue("@ASIAPU", Registro.Item("ASIAPU"))
                 Adaptador.SelectCommand.Parameters.AddWithValue("@ORDAPU", Registro.Item("ORDAPU"))
@@ -167,7 +171,7 @@ Partial Public Class MantenimientoSQLServer
         Adaptador.Update(Tabla)
 
 
-        Resultado = True
+        Resultado = Not Fallo
 
         fnc_CierraConexion(False)
         MantenerConexion = False
@@ -179,6 +183,7 @@ Partial Public Class MantenimientoSQLServer
 
 Err_Rtn:
         Debug.Print(Err.Description)
+        Fallo = True
         Resume Next
     End Function
 
@@ -327,7 +332,7 @@ Err_Rtn:
                 TypeOf ValCampos(i) Is ULong Or
                 TypeOf ValCampos(i) Is UShort Or
                 TypeOf ValCampos(i) Is Double Then
-                Sql += ValCampos(i).ToString
+                Sql += Convert.ToString(ValCampos(i), System.Globalization.CultureInfo.InvariantCulture)
 
             ElseIf TypeOf ValCampos(i) Is System.Enum Then
                 Sql += CInt(ValCampos(i)).ToString
@@ -345,9 +350,11 @@ Err_Rtn:
         Sql = Left(Sql, Sql.Length - 4)
 
         Comando = New SqlCommand(Sql, Conexion)
+        If EnTransaccion Then Comando.Transaction = ActualTransaccion
         Comando.Parameters.AddRange(Parametros.ToArray)
 
         Dim CadenaLog As String
+        Static Reintentando As Boolean
 
         ExisteCodigo = False
 
@@ -370,7 +377,11 @@ Err_Rtn:
             Reader.Dispose()
 
         Catch ex As System.InvalidOperationException
-            ExisteCodigo = ExisteCodigo(Tabla, Ubicacion, NomCampo, ValCampo, NomCampo2, ValCampo2, NomCampo3, ValCampo3, NomCampo4, ValCampo4, NomCampo5, ValCampo5, NomCampo6, ValCampo6)
+            If Not Reintentando Then
+                Reintentando = True
+                ExisteCodigo = ExisteCodigo(Tabla, Ubicacion, NomCampo, ValCampo, NomCampo2, ValCampo2, NomCampo3, ValCampo3, NomCampo4, ValCampo4, NomCampo5, ValCampo5, NomCampo6, ValCampo6)
+                Reintentando = False
+            End If
             Exit Function
         Catch ex As Exception
             'error
@@ -392,6 +403,7 @@ Err_Rtn:
     Public Shared Function fnc_PropiedadesCampos(Tabla As String, Ubicacion As String, Campos() As String) As Collection
 
         Dim IsOpen As Boolean
+        Static Reintentando As Boolean
 
         MantenerConexion = True
 
@@ -464,7 +476,8 @@ Err_Rtn:
                             Case SqlDbType.Binary.ToString.ToLower,
                                 SqlDbType.TinyInt.ToString.ToLower,
                                 SqlDbType.VarBinary.ToString.ToLower,
-                                SqlDbType.Image.ToString.ToLower
+                                SqlDbType.Image.ToString.ToLower,
+                                SqlDbType.Timestamp.ToString.ToLower
 
                                 Org.Add(TypeCode.Byte, "TIPODATO")
 
@@ -497,8 +510,7 @@ Err_Rtn:
                                 SqlDbType.DateTime2.ToString.ToLower,
                                 SqlDbType.DateTimeOffset.ToString.ToLower,
                                 SqlDbType.SmallDateTime.ToString.ToLower,
-                                SqlDbType.Time.ToString.ToLower,
-                                SqlDbType.Timestamp.ToString.ToLower
+                                SqlDbType.Time.ToString.ToLower
                                 Org.Add(TypeCode.DateTime, "TIPODATO")
                             Case Else
                                 Org.Add(TypeCode.Object, "TIPODATO")
@@ -537,10 +549,15 @@ Err_Rtn:
 
             Proyeccion.Dispose()
 
-        Catch ex As System.InvalidOperationException
+        Catch ex As System.InvalidOperationException When Not Reintentando
             ' The retry receives Campos already extended with the keys, which the duplicate check
             ' absorbs.
-            fnc_PropiedadesCampos = fnc_PropiedadesCampos(Tabla, Ubicacion, Campos)
+            Reintentando = True
+            Try
+                fnc_PropiedadesCampos = fnc_PropiedadesCampos(Tabla, Ubicacion, Campos)
+            Finally
+                Reintentando = False
+            End Try
             Exit Function
         Catch ex As Exception
             'error
@@ -564,6 +581,7 @@ Err_Rtn:
         Dim I As Integer
         Dim Lista As String
         Dim Primarias As Generic.Dictionary(Of String, Long)
+        Static Reintentando As Boolean
 
         IsOpen = True
         If Not (Conexion Is Nothing) AndAlso Not V_EstadoConexion = ConnectionState.Closed AndAlso Conexion.Database.ToUpper = Ubicacion.ToUpper Then
@@ -583,6 +601,7 @@ Err_Rtn:
 
 
             Comando = New SqlCommand("SELECT TOP 1 * FROM " & Tabla & ";", Conexion)
+            If EnTransaccion Then Comando.Transaction = ActualTransaccion
 
             ' KeyInfo makes the schema table report IsKey, and TOP 1 keeps the read to a single
             ' row.
@@ -619,8 +638,13 @@ Err_Rtn:
             Reader.Close()
             Reader.Dispose()
 
-        Catch ex As System.InvalidOperationException
-            fnc_ObtenerClaves = fnc_ObtenerClaves(Tabla, Ubicacion)
+        Catch ex As System.InvalidOperationException When Not Reintentando
+            Reintentando = True
+            Try
+                fnc_ObtenerClaves = fnc_ObtenerClaves(Tabla, Ubicacion)
+            Finally
+                Reintentando = False
+            End Try
             Exit Function
         Catch ex As Exception
             fnc_ObtenerClaves = New String() {}
@@ -639,6 +663,7 @@ Err_Rtn:
 
         Dim Resultado As New DataTable
         Dim IsOpen As Boolean
+        Static Reintentando As Boolean
 
         IsOpen = True
         If Not (Conexion Is Nothing) AndAlso Not V_EstadoConexion = ConnectionState.Closed AndAlso Conexion.Database.ToUpper = Ubicacion.ToUpper Then
@@ -653,16 +678,22 @@ Err_Rtn:
             Dim Org As SqlClient.SqlCommand
             Dim Org3 As SqlClient.SqlDataAdapter
             Org = New SqlClient.SqlCommand(SentenciaSql, Conexion)
+            If EnTransaccion Then Org.Transaction = ActualTransaccion
             Org3 = New SqlClient.SqlDataAdapter(Org)
 
-            ' On any error other than InvalidOperationException the same table is returned,
+            ' On any error other than a first InvalidOperationException the same table is returned,
             ' possibly empty.
             Org3.Fill(Resultado)
 
             fnc_CargarDatos = Resultado
 
-        Catch ex As System.InvalidOperationException
-            fnc_CargarDatos = fnc_CargarDatos(SentenciaSql, Ubicacion)
+        Catch ex As System.InvalidOperationException When Not Reintentando
+            Reintentando = True
+            Try
+                fnc_CargarDatos = fnc_CargarDatos(SentenciaSql, Ubicacion)
+            Finally
+                Reintentando = False
+            End Try
             Exit Function
         Catch ex As Exception
             fnc_CargarDatos = Resultado

@@ -48,21 +48,24 @@ Partial Public Class MantenimientoSQLServer
                 ' instead of failing.
                 dstDatosDestino.Tables(0).Merge(DatosInsertar, False, MissingSchemaAction.Ignore)
                 dstDatosDestino.Tables(0).TableName = Tabla
-                SBC = New SqlClient.SqlBulkCopy(Conexion)
-                SBC.DestinationTableName = Tabla
-                ' 0 removes the time limit, so large loads are not cut off.
-                SBC.BulkCopyTimeout = 0
-                ' Columns are mapped by name, so the DataTable's column order does not need to
-                ' match the table's.
-                For Each DC In dstDatosDestino.Tables(0).Columns
-                    SBC.ColumnMappings.Add(DC.ColumnName, DC.ColumnName)
-                Next
+                SBC = New SqlClient.SqlBulkCopy(Conexion, SqlClient.SqlBulkCopyOptions.Default, If(EnTransaccion, ActualTransaccion, Nothing))
+                Try
+                    SBC.DestinationTableName = Tabla
+                    ' 0 removes the time limit, so large loads are not cut off.
+                    SBC.BulkCopyTimeout = 0
+                    ' Columns are mapped by name, so the DataTable's column order does not need to
+                    ' match the table's.
+                    For Each DC In dstDatosDestino.Tables(0).Columns
+                        SBC.ColumnMappings.Add(DC.ColumnName, DC.ColumnName)
+                    Next
 
-                SBC.WriteToServer(dstDatosDestino.Tables(0))
-                SBC.Close()
+                    SBC.WriteToServer(dstDatosDestino.Tables(0))
+                Finally
+                    SBC.Close()
 
-                dstDatosDestino.Dispose()
-                SDAParadox.Dispose()
+                    dstDatosDestino.Dispose()
+                    SDAParadox.Dispose()
+                End Try
             End If
             bolRet = True
 
@@ -124,7 +127,7 @@ Partial Public Class MantenimientoSQLServer
                         strFiltro &= "[" & PK.ColumnName & "] = "
                         Select Case PK.DataType.FullName
                             Case "System.Int16", "System.Integer", "System.Int64", "System.Int32", "System.Long", "System.Byte", "System.Decimal", "System.Double", "System.Single"
-                                strFiltro &= DR2(PK.ColumnName).ToString()
+                                strFiltro &= Convert.ToString(DR2(PK.ColumnName), Globalization.CultureInfo.InvariantCulture)
                             Case Else
                                 strFiltro &= "'" & DR2(PK.ColumnName).ToString().Replace("'", "''") & "'"
                         End Select
@@ -132,7 +135,7 @@ Partial Public Class MantenimientoSQLServer
                     Next
                     ' Cutting 4 characters removes the trailing "AND " left by the loop. The row
                     ' is kept only when no stored row has the same key.
-                    If dstDatosExistentes.Select(Left(strFiltro, Len(strFiltro) - 4)).Count = 0 Then
+                    If strFiltro = "" OrElse dstDatosExistentes.Select(Left(strFiltro, Len(strFiltro) - 4)).Count = 0 Then
                         dstDatosFuturos.ImportRow(DR2)
                     End If
                 Next
@@ -216,7 +219,7 @@ Partial Public Class MantenimientoSQLServer
                             strFiltro &= "[" & PK.ColumnName & "] = "
                             Select Case PK.DataType.FullName
                                 Case "System.Int16", "System.Integer", "System.Int64", "System.Int32", "System.Long", "System.Byte", "System.Decimal", "System.Double", "System.Single"
-                                    strFiltro &= DR2(PK.ColumnName).ToString()
+                                    strFiltro &= Convert.ToString(DR2(PK.ColumnName), Globalization.CultureInfo.InvariantCulture)
                                 Case Else
                                     strFiltro &= "'" & DR2(PK.ColumnName).ToString().Replace("'", "''") & "'"
                             End Select
@@ -224,14 +227,14 @@ Partial Public Class MantenimientoSQLServer
                         Next
                         ' The filter uses the destination's key column names, so DatosInsertar
                         ' must contain those columns.
-                        If DatosInsertar.Select(Left(strFiltro, Len(strFiltro) - 4)).Count = 0 Then
+                        If strFiltro = "" OrElse DatosInsertar.Select(Left(strFiltro, Len(strFiltro) - 4)).Count = 0 Then
                             dstDatosDestinoSinFiltroRepetidos.ImportRow(DR2)
                         End If
                     Next
                 End If
 
-                ' The return value of this second insert becomes the result of the method.
-                bolRet = fnc_InsertarRegistrosNuevos(Tabla, dstDatosDestinoSinFiltroRepetidos, UbicacionDestino, EtiquetaInformativa, InsertarTextoLblFIC)
+                ' The method succeeds only when both inserts succeed.
+                bolRet = bolRet And fnc_InsertarRegistrosNuevos(Tabla, dstDatosDestinoSinFiltroRepetidos, UbicacionDestino, EtiquetaInformativa, InsertarTextoLblFIC)
 
                 dstDatosDestino.Dispose()
                 dstDatosDestinoSinFiltroRepetidos.Dispose()

@@ -242,6 +242,7 @@ Partial Public Class MantenimientoSQLServer
         Dim RS As SqlDataReader
         Dim CR As SqlCommand
         Dim NoCerrar As Boolean = True
+        Static Reintentando As Boolean
         ' Each prefix matches codes that start with it. Any % or _ inside a prefix still works as
         ' a LIKE wildcard.
         SC = "CODCFG LIKE @Campos + '%'"
@@ -271,6 +272,9 @@ Partial Public Class MantenimientoSQLServer
             TR = New Collection()
 
             CR = New SqlClient.SqlCommand("SELECT * FROM F_CFG WHERE " & SC & " ORDER BY CODCFG;", Conexion)
+            If EnTransaccion Then
+                CR.Transaction = ActualTransaccion
+            End If
             ' @Campos is always added. A Nothing prefix becomes "", which matches every code.
             CR.Parameters.AddWithValue("@Campos", If(Campos, ""))
             If Campos2 <> "" Then CR.Parameters.AddWithValue("@Campos2", Campos2)
@@ -298,10 +302,16 @@ Partial Public Class MantenimientoSQLServer
             CR.Dispose()
             RS.Close()
             RS.Dispose()
-        Catch ex As InvalidOperationException
+        Catch ex As InvalidOperationException When Not Reintentando
             '////No hay resultados que leer. error del porveedor es que un reader no puede ejecutar el close si no ha terminado
-            Return prc_LeerConfiguraciones(Campos, Campos2, Campos3, Campos4, Campos5, Campos6, Ubicacion)
+            Reintentando = True
+            Try
+                Return prc_LeerConfiguraciones(Campos, Campos2, Campos3, Campos4, Campos5, Campos6, Ubicacion)
+            Finally
+                Reintentando = False
+            End Try
         Catch ex As Exception
+            If RS IsNot Nothing AndAlso Not RS.IsClosed Then RS.Close()
             TR = New Collection()
         Finally
             fnc_CierraConexion()
@@ -314,6 +324,7 @@ Partial Public Class MantenimientoSQLServer
     Public Shared Function prc_GrabarConfiguraciones(Tabla As Collection, Ubicacion As String) As Boolean
         MantenerConexion = True
         Dim NoCerrar As Boolean = True
+        Static Reintentando As Boolean
 
         If Not (Conexion IsNot Nothing AndAlso
                 V_EstadoConexion <> ConnectionState.Closed AndAlso
@@ -338,11 +349,16 @@ Partial Public Class MantenimientoSQLServer
                 Nothing,
                 fnc_ObtenerClaves("F_CFG", Ubicacion)
             )
-        Catch ex As InvalidOperationException
+        Catch ex As InvalidOperationException When Not Reintentando
             '////No hay resultados que leer. error del porveedor es que un reader no puede ejecutar el close si no ha terminado
-            Return prc_GrabarConfiguraciones(Tabla, Ubicacion)
+            Reintentando = True
+            Try
+                Return prc_GrabarConfiguraciones(Tabla, Ubicacion)
+            Finally
+                Reintentando = False
+            End Try
         Catch ex As Exception
-            ' Any error other than InvalidOperationException is reported as False.
+            ' Any error other than a first InvalidOperationException is reported as False.
             Return False
         Finally
             fnc_CierraConexion()
@@ -360,6 +376,7 @@ Partial Public Class MantenimientoSQLServer
         Dim Indice As String = ""
         Dim Valor
         Dim NoCerrar As Boolean = True
+        Static Reintentando As Boolean
 
         If Not (Conexion IsNot Nothing AndAlso
                 V_EstadoConexion <> ConnectionState.Closed AndAlso
@@ -435,14 +452,20 @@ Partial Public Class MantenimientoSQLServer
             CR.Dispose()
             RS.Close()
             RS.Dispose()
-        Catch ex As InvalidOperationException
+        Catch ex As InvalidOperationException When Not Reintentando
             '////No hay resultados que leer. error del porveedor es que un reader no puede ejecutar el close si no ha terminado
             Debug.Print("CargaTabla -> " & ex.Message)
-            Return CargaTabla(Seleccion, Ubicacion, IndiceTabla, DevolverNulos)
+            Reintentando = True
+            Try
+                Return CargaTabla(Seleccion, Ubicacion, IndiceTabla, DevolverNulos)
+            Finally
+                Reintentando = False
+            End Try
         Catch ex As SqlException
             Debug.Print("CargaTabla -> " & ex.Message)
             Return New Collection
         Catch ex As Exception
+            If RS IsNot Nothing AndAlso Not RS.IsClosed Then RS.Close()
             Debug.Print("CargaTabla -> " & ex.Message)
             Return New Collection
         Finally
@@ -459,6 +482,7 @@ Partial Public Class MantenimientoSQLServer
         MantenerConexion = True
         Dim TR, RTR As Collection
         Dim NoCerrar As Boolean = True
+        Static Reintentando As Boolean
 
         If Not (Conexion IsNot Nothing AndAlso
                 V_EstadoConexion <> ConnectionState.Closed AndAlso
@@ -505,9 +529,14 @@ Partial Public Class MantenimientoSQLServer
             ' Ahora el resultado pasará ordenadamente.
             Return RTR
 
-        Catch ex As InvalidOperationException
+        Catch ex As InvalidOperationException When Not Reintentando
             '////No hay resultados que leer. error del porveedor es que un reader no puede ejecutar el close si no ha terminado
-            Return CargaTablaMI1(Seleccion, Ubicacion, IndiceTabla)
+            Reintentando = True
+            Try
+                Return CargaTablaMI1(Seleccion, Ubicacion, IndiceTabla)
+            Finally
+                Reintentando = False
+            End Try
         Catch ex As SqlException
             Return New Collection
         Catch ex As Exception
@@ -591,6 +620,13 @@ Partial Public Class MantenimientoSQLServer
                             ValorReal = #1/1/1900#
                         End If
                     Case Else
+                        Do While valorstr.StartsWith("(") AndAlso valorstr.EndsWith(")")
+                            valorstr = Mid(valorstr, 2, valorstr.Length - 2)
+                        Loop
+                        If valorstr.StartsWith("N'") Then valorstr = Mid(valorstr, 2)
+                        If valorstr.Length >= 2 AndAlso valorstr.StartsWith("'") AndAlso valorstr.EndsWith("'") Then
+                            valorstr = Mid(valorstr, 2, valorstr.Length - 2).Replace("''", "'")
+                        End If
                         ValorReal = valorstr
                         ' limpiando de valores con prefijo n
                         If ValorReal.ToString.StartsWith("""") Then

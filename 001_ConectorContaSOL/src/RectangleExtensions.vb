@@ -36,11 +36,16 @@ Public Module RectangleExtensions
 
             Return False
         Else
-            'Alguna esquina dentro.
+            'Alguna esquina dentro, o los rectángulos se solapan.
             If EnRectangulo(Rectangulo, New Point(Rec.X, Rec.Y)) Then Return True
             If EnRectangulo(Rectangulo, New Point(Rec.X, Rec.Y + Rec.Height)) Then Return True
             If EnRectangulo(Rectangulo, New Point(Rec.X + Rec.Width, Rec.Y)) Then Return True
             If EnRectangulo(Rectangulo, New Point(Rec.X + Rec.Width, Rec.Y + Rec.Height)) Then Return True
+
+            If Rec.X <= Rectangulo.X + Rectangulo.Width AndAlso Rectangulo.X <= Rec.X + Rec.Width AndAlso
+                Rec.Y <= Rectangulo.Y + Rectangulo.Height AndAlso Rectangulo.Y <= Rec.Y + Rec.Height Then
+                Return True
+            End If
 
             Return False
         End If

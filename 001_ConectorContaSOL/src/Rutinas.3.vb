@@ -97,7 +97,7 @@ Partial Public Module Rutinas
         Dim letra As String
         Dim Numero As Double
 
-        Numero = NIF.Substring(1, NIF.IndexOf("-", 1))
+        Numero = NIF.Substring(0, NIF.IndexOf("-", 1))
         letra = fnc_LetraNIF(Numero)
 
         If letra <> Right(NIF, 1) Then

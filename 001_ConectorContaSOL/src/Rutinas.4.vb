@@ -388,7 +388,9 @@ fError:
             WebResp.Close()
             WebResp = Nothing
             Return True
-        Catch
+        Catch ex As Exception
+            Dim WebEx As System.Net.WebException = TryCast(ex, System.Net.WebException)
+            If WebEx IsNot Nothing AndAlso WebEx.Response IsNot Nothing Then WebEx.Response.Close()
             WebResp = Nothing
             WebReq = Nothing
             Return False
@@ -423,11 +425,11 @@ fError:
     ' FUNCION PARA COMPROBAR SI EXISTE UN FICHERO EN CONCRETO EN UN DIRECTORIO
     Public Function ExisteFicheroEnDirectorio(ByVal Directorio As String, ByVal Fichero As String, ByVal SoloInicioNombre As Boolean) As Boolean
         If SoloInicioNombre Then
-            ' The match is a case-sensitive substring test on the full path, using the file name
+            ' The match is a case-sensitive test on the file name, using the searched name
             ' with its accents removed. Only the top level of the folder is searched.
-            Return Directory.EnumerateFiles(Directorio).Where(Function(x) x.Contains(fnc_QuitaTildesRespetandoMayusculasMinusculas(Fichero))).Count > 0
+            Return Directory.EnumerateFiles(Directorio).Where(Function(x) Path.GetFileName(x).StartsWith(fnc_QuitaTildesRespetandoMayusculasMinusculas(Fichero), StringComparison.Ordinal)).Count > 0
         Else
-            Return Directory.EnumerateFiles(Directorio).Where(Function(x) x.Contains(fnc_QuitaTildesRespetandoMayusculasMinusculas(Fichero))).Count > 0
+            Return Directory.EnumerateFiles(Directorio).Where(Function(x) String.Equals(Path.GetFileName(x), fnc_QuitaTildesRespetandoMayusculasMinusculas(Fichero), StringComparison.Ordinal)).Count > 0
         End If
     End Function
 

@@ -134,15 +134,15 @@ Partial Public Module Rutinas
                 Formu.Location = ControlFoco.PointToScreen(Point.Empty) + New Point(ControlFoco.Width - EspacioLibre - Formu.Width, 0 - EspacioLibre - Formu.Height)
         End Select
         ' If the form would leave the screen of the control, it is centred on that screen instead.
-        If Formu.Top < 0 Or Formu.Left < 0 Or Formu.Left + Formu.Width > System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Width Or Formu.Top + Formu.Height > System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Height Then
+        If Formu.Top < System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Top Or Formu.Left < System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Left Or Formu.Left + Formu.Width > System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Right Or Formu.Top + Formu.Height > System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Bottom Then
             GoTo PonEnCentro
         End If
         Exit Sub
 PonEnCentro:
         ' The Double result is rounded on assignment. A screen 1080 high and a form 301 high give
         ' Top 390.
-        Formu.Top = System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Height / 2 - Formu.Height / 2
-        Formu.Left = System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Width / 2 - Formu.Width / 2
+        Formu.Top = System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Top + System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Height / 2 - Formu.Height / 2
+        Formu.Left = System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Left + System.Windows.Forms.Screen.FromControl(ControlFoco).Bounds.Width / 2 - Formu.Width / 2
 
     End Sub
 
@@ -439,10 +439,10 @@ PonEnCentro:
 
     Public Sub prc_AbrirCarpetaEnExplorador(ByVal Carpeta As String)
         On Error Resume Next
-        ' An existing file is launched with Shell. Anything else is handed to Explorer. Errors
+        ' An existing file is opened with its associated program. Anything else is handed to Explorer. Errors
         ' from either are ignored.
         If IO.File.Exists(Carpeta) Then
-            Shell(Carpeta, AppWinStyle.NormalFocus)
+            Process.Start(New ProcessStartInfo(Carpeta) With {.UseShellExecute = True})
         Else
             Process.Start("explorer.exe", Carpeta)
         End If
@@ -518,7 +518,7 @@ PonEnCentro:
         For contColeccion = 1 To ColeccionOrigen.Count
 
             chaveColeccion = fnc_ObtenerKeyColeccion(ColeccionOrigen, contColeccion)
-            valorColeccion = ColeccionOrigen.Item(chaveColeccion)
+            valorColeccion = ColeccionOrigen.Item(contColeccion)
 
             If EsTabla Then
                 valorColeccion = ColeccionOrigen.Item(contColeccion)

@@ -37,7 +37,7 @@ Partial Public Module Rutinas
         End If
         With xlsApp
             .Application.Workbooks.Add()
-            .Application.Workbooks(.Application.Workbooks.Count - 1).Activate()
+            .Application.Workbooks(.Application.Workbooks.Count).Activate()
             ' An Excel instance started through automation stays hidden until Visible is set.
             .Application.Visible = True
         End With

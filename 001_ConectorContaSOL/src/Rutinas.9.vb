@@ -24,7 +24,7 @@ Partial Public Module Rutinas
         sDirPath = StringExtensions.Left(sDirPath, 1)
 
         cUbicacionActual = Space(255)
-        If cUbicacionActual <> "" Then
+        If Trim(Replace(cUbicacionActual, Chr(0), "")) <> "" Then
             UbiDecl = Trim(Replace(cUbicacionActual, Chr(0), ""))
             bDirBase = False
         Else
@@ -256,6 +256,10 @@ Partial Public Module Rutinas
                 End If
                 If Not fnc_ExisteDirectorio(UbiDecl & IIf(bDirBase = False, "ContaSOL\", "") & "IVA\349\") Then
                     MkDir(UbiDecl & IIf(bDirBase = False, "ContaSOL\", "") & "IVA\349\")
+                    Application.DoEvents()
+                End If
+                If Not fnc_ExisteDirectorio(UbiDecl & IIf(bDirBase = False, "ContaSOL\", "") & "IVA\140\") Then
+                    MkDir(UbiDecl & IIf(bDirBase = False, "ContaSOL\", "") & "IVA\140\")
                     Application.DoEvents()
                 End If
                 If Not fnc_ExisteDirectorio(UbiDecl & IIf(bDirBase = False, "ContaSOL\", "") & "IRPF\") Then

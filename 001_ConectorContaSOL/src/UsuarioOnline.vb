@@ -281,7 +281,7 @@ Public Class Clase_UsuarioalnoMexOnline
 
             Dim xDatosUsuario As Collection = Nothing
 
-            If xDatosUsuario.Count > 0 Then
+            If xDatosUsuario IsNot Nothing AndAlso xDatosUsuario.Count > 0 Then
 
                 UsuarioRegistrado.cIPServidor = xDatosUsuario.Item("IPSUAC")
 
@@ -298,6 +298,7 @@ Public Class Clase_UsuarioalnoMexOnline
                     ' starts.
                     Select Case If(UsuarioRegistrado.cPasswordNube = "", 1, fnc_PasswordNubeLeer(UsuarioRegistrado.cPasswordNube))
                         Case 1, 2
+                            xEntradaErronea = True
                         Case 0
                             xCreadaBBDD = True
                     End Select
@@ -372,7 +373,7 @@ Public Class Clase_UsuarioalnoMexOnline
 
             Dim xDatosUsuario As Collection = Nothing
 
-            If xDatosUsuario.Count > 0 Then
+            If xDatosUsuario IsNot Nothing AndAlso xDatosUsuario.Count > 0 Then
 
                 UsuarioRegistrado.cIPServidor = xDatosUsuario.Item("IPSUAC")
 

@@ -13,9 +13,9 @@ Public Class Clase_BotonRibbon
     End Sub
 
     ''' <summary>
-    ''' The getter returns the stored caption, including any " (ID)" suffix the setter added, so
-    ''' reading and writing back appends the ID again, e.g. "Ventas (12)" becomes "Ventas (12)
-    ''' (12)".
+    ''' The getter returns the stored caption, including any " (ID)" suffix the setter added; the
+    ''' setter drops that suffix from an incoming value before adding it, so reading and writing
+    ''' back keeps a single suffix, e.g. "Ventas (12)" stays "Ventas (12)".
     ''' </summary>
     Public Property Text As String
         Get
@@ -49,6 +49,10 @@ Public Class Clase_BotonRibbon
 
         End Get
         Set(value As String)
+            Dim sSufijo As String = " (" & MiOpcion.ID & ")"
+            If cl_Ribbon.MostrarID = True AndAlso value IsNot Nothing AndAlso value.EndsWith(sSufijo) Then
+                value = value.Substring(0, value.Length - sSufijo.Length)
+            End If
             If TypeOf (MiOpcion.Objeto) Is RibbonMenu Then
                 ' With cl_Ribbon.MostrarID true, value "Ventas" for ID 12 is stored as "Ventas
                 ' (12)".

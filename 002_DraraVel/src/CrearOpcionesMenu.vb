@@ -777,10 +777,8 @@ Module CrearOpcionesMenu
         ' An absent Visible element means the option is shown; only the special-customer check
         ' below can still hide it.
         If Elemento.Elements("Visible").Value Is Nothing Then Opcion.Visible = True Else Opcion.Visible = Elemento.Elements("Visible").Value
-        ' This line reads the Visible value from the line above, so it must stay after it. It also
-        ' runs before the special-customer check below, so it sees the value from the XML, not the
-        ' hidden one.
-        If Elemento.Elements("RepetirEnSplit").Value Is Nothing Then Opcion.RepetirEnSplit = True Else Opcion.RepetirEnSplit = (Opcion.Visible = CBool(Elemento.Elements("RepetirEnSplit").Value))
+        ' The repeat-in-split flag is taken from its own element, independently of Visible.
+        If Elemento.Elements("RepetirEnSplit").Value Is Nothing Then Opcion.RepetirEnSplit = True Else Opcion.RepetirEnSplit = CBool(Elemento.Elements("RepetirEnSplit").Value)
         If Elemento.Elements("IDPadre").Value Is Nothing Then Opcion.IDPadre = 0 Else Opcion.IDPadre = Elemento.Elements("IDPadre").Value
         If Elemento.Elements("Presionado").Value Is Nothing Then Opcion.Presionado = False Else Opcion.Presionado = Elemento.Elements("Presionado").Value
         If Elemento.Elements("ClienteEspecial").Value Is Nothing Then Opcion.ClienteEspecial = "" Else Opcion.ClienteEspecial = Elemento.Elements("ClienteEspecial").Value

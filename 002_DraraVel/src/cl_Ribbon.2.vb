@@ -290,7 +290,7 @@ Partial Public Class cl_Ribbon
             ' The search box is added only when no specific ribbon option was requested.
             If OpcionRibbon = "" Then
                 Dim Colores() As String = ColorText.Split(";"c)
-                Dim ColorTextoEscritura As Color = Color.White
+                Dim ColorTextoEscritura As Color = Color.FromArgb(CInt(Colores(0)), CInt(Colores(1)), CInt(Colores(2)))
                 Dim MiClaseRibbonTextBusqueda As New Clase_RibbonTextBusqueda(Me, ColorTextoEscritura)
                 MiRibbon.ConfigToolBar.Items.Add(MiClaseRibbonTextBusqueda)
             End If
@@ -364,13 +364,19 @@ Partial Public Class cl_Ribbon
         MiRibbon.RibbonStyle.ColorSet(StyleColor.ItemText) = Color.White
 
         ' BrochaApp and BrochaForm are shared, so a new brush here changes what every instance
-        ' paints with. The old brush is disposed first so repeated calls do not pile up GDI
-        ' handles.
-        If BrochaApp IsNot Nothing Then BrochaApp.Dispose()
-        BrochaApp = New SolidBrush(ColorFuerte)
+        ' paints with. An existing brush is recoloured in place so repeated calls do not pile up
+        ' GDI handles.
+        If TypeOf BrochaApp Is SolidBrush Then
+            DirectCast(BrochaApp, SolidBrush).Color = ColorFuerte
+        Else
+            BrochaApp = New SolidBrush(ColorFuerte)
+        End If
 
-        If BrochaForm IsNot Nothing Then BrochaForm.Dispose()
-        BrochaForm = New SolidBrush(ColorFondoForm)
+        If TypeOf BrochaForm Is SolidBrush Then
+            DirectCast(BrochaForm, SolidBrush).Color = ColorFondoForm
+        Else
+            BrochaForm = New SolidBrush(ColorFondoForm)
+        End If
 
         MiRibbon.RibbonStyle.BrushSet.SetBrush(StyleBrush.ApplicationMenuMainPaneBackground, BrochaApp)
         MiRibbon.RibbonStyle.BrushSet.SetBrush(StyleBrush.GroupBackground, BrochaApp)

@@ -85,11 +85,18 @@ Partial Public Class cl_Ribbon : Implements IDisposable
             MiPestaña = (From id As OpcionesMenu In ListaID Where id.Nombre = UltimoTabVisible Take 1).ElementAtOrDefault(0)
             ' The previous tab is selected before its shortcuts are rebuilt. This pass mirrors the
             ' clearing pass above, but it assigns fnc_ShortCutKeys(ShortCut) instead of Keys.None.
-            MiPestaña.Objeto.Selected = True
+            Dim MiRibbonTab As C1.Win.C1Ribbon.RibbonTab = Nothing
+            If TypeOf (MiPestaña.Objeto) Is C1.Win.C1Ribbon.RibbonTab Then
+                MiRibbonTab = CType(MiPestaña.Objeto, C1.Win.C1Ribbon.RibbonTab)
+            ElseIf TypeOf (MiPestaña.Objeto) Is C1.Win.C1Ribbon.RibbonContextualTabGroup Then
+                If CType(MiPestaña.Objeto, C1.Win.C1Ribbon.RibbonContextualTabGroup).Tabs.Count > 0 Then
+                    MiRibbonTab = CType(MiPestaña.Objeto, C1.Win.C1Ribbon.RibbonContextualTabGroup).Tabs(0)
+                End If
+            End If
+            If MiRibbonTab IsNot Nothing Then MiRibbonTab.Selected = True
             If Err.Number = 0 Then
-                If TypeOf (MiPestaña.Objeto) Is C1.Win.C1Ribbon.RibbonContextualTabGroup Then
-                    If CType(MiPestaña.Objeto, C1.Win.C1Ribbon.RibbonContextualTabGroup).Tabs.Count > 0 Then
-                        For Each MiGroup As C1.Win.C1Ribbon.RibbonGroup In MiPestaña.Objeto.Tabs(0).Groups
+                If MiRibbonTab IsNot Nothing Then
+                        For Each MiGroup As C1.Win.C1Ribbon.RibbonGroup In MiRibbonTab.Groups
                             For Each MiItem As C1.Win.C1Ribbon.RibbonItem In MiGroup.Items
                                 If Microsoft.VisualBasic.Left(MiItem.Name, 1) = "s" Then
                                     MiTab = MiOpcion(CInt(Microsoft.VisualBasic.Right(MiItem.Name, MiItem.Name.Length - 1)))
@@ -140,7 +147,6 @@ Partial Public Class cl_Ribbon : Implements IDisposable
                                 End If
                             Next
                         Next
-                    End If
                 End If
             End If
         Catch ex As Exception
@@ -155,6 +161,8 @@ Partial Public Class cl_Ribbon : Implements IDisposable
         Dim MiTab As C1.Win.C1Ribbon.RibbonContextualTabGroup
         ' ID 0 is never looked up and leaves every caption unchanged.
         If ID = 0 Then Exit Sub
+        ' A caption read back with its " (ID)" suffix gets the suffix only once.
+        If MostrarID AndAlso Texto.EndsWith(" (" & ID.ToString & ")") Then Texto = Texto.Substring(0, Texto.Length - (" (" & ID.ToString & ")").Length)
         For K As Integer = 0 To MiRibbon.ContextualTabGroups.Count - 1
             MiTab = MiRibbon.ContextualTabGroups(K)
             For Each FilaTab In MiTab.Tabs

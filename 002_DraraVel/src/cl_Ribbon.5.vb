@@ -17,13 +17,13 @@ Partial Public Class cl_Ribbon
 
         For X As Integer = 0 To F.Length - 1
             Select Case F(X)
-                Case "Ctrl" : Shift = Keys.Control
-                Case "Control" : Shift = Keys.Control
-                Case "Alt" : Shift = Keys.Alt
-                Case "Mayus" : Shift = Keys.Shift
-                Case "Mayusculas" : Shift = Keys.Shift
-                Case "Mayuscula" : Shift = Keys.Shift
-                Case "Mayús" : Shift = Keys.Shift
+                Case "Ctrl" : Shift = Shift Or Keys.Control
+                Case "Control" : Shift = Shift Or Keys.Control
+                Case "Alt" : Shift = Shift Or Keys.Alt
+                Case "Mayus" : Shift = Shift Or Keys.Shift
+                Case "Mayusculas" : Shift = Shift Or Keys.Shift
+                Case "Mayuscula" : Shift = Shift Or Keys.Shift
+                Case "Mayús" : Shift = Shift Or Keys.Shift
                 Case "F1" : Ctrl = Keys.F1
                 Case "F2" : Ctrl = Keys.F2
                 Case "F3" : Ctrl = Keys.F3

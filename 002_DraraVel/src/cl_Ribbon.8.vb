@@ -114,7 +114,7 @@ Partial Public Class cl_Ribbon
             F_IDAux.Clear()
             F_IDAux = Nothing
             F_ID.Clear()
-            F_IDAux = Nothing
+            F_ID = Nothing
 
             ListaID.Clear()
             ListaID = Nothing

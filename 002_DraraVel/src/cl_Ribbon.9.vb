@@ -136,6 +136,7 @@ Partial Public Class cl_Ribbon
             ' option a second time.
             If Not V_EnCmbBUS_SelectedIndexChanged AndAlso txtBUS.Text <> "" Then
                 V_EnCmbBUS_SelectedIndexChanged = True
+                Try
                 txtBUS.Text = ""
                 cmbBUS.prc_CierraItems()
                 ' Pending messages, such as the list closing, are handled before the chosen option
@@ -154,7 +155,9 @@ Partial Public Class cl_Ribbon
                         prc_BotonClick(Opc.Objeto, New System.EventArgs)
                     End If
                 End If
-                V_EnCmbBUS_SelectedIndexChanged = False
+                Finally
+                    V_EnCmbBUS_SelectedIndexChanged = False
+                End Try
             End If
             cmbBUS.SelectedIndex = -1
         Catch ex As Exception

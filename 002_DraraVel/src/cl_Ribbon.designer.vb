@@ -181,7 +181,8 @@ Partial Public Class cl_Ribbon
 #Region "Iconos"
     Private Function fnc_Imagen(Icono As String, Tama As Integer, Optional Activado As Boolean = True, Optional EnPopUp As Boolean = False) As Image
         If Icono.Contains(".ico") Then
-            fnc_Imagen = fnc_Icono(Icono, Tama, Activado, EnPopUp).ToBitmap
+            Dim icoTmp As Icon = fnc_Icono(Icono, Tama, Activado, EnPopUp)
+            If icoTmp IsNot Nothing Then fnc_Imagen = icoTmp.ToBitmap
         Else
             Try
                 Dim bit32 As Image
@@ -200,6 +201,8 @@ Partial Public Class cl_Ribbon
                     Dim bmp As New Bitmap(16, 16)
                     Dim hIcon As IntPtr = bmp.GetHicon()
                     fnc_Imagen = Icon.FromHandle(hIcon).ToBitmap
+                    prc_DestruyeIcono(hIcon)
+                    bmp.Dispose()
                     TimIconosSuma += TimIconos.ElapsedTicks
                     Exit Function
                 End If
@@ -228,7 +231,9 @@ Partial Public Class cl_Ribbon
                         bit32 = ico32(cl_Iconos.TipoIcono.Size32).ToBitmap
                     End If
                 Else
-                    bit32 = Image.FromStream(mstr32)
+                    Using imgTmp As Image = Image.FromStream(mstr32)
+                        bit32 = New Bitmap(imgTmp)
+                    End Using
                 End If
                 mstr32.Close()
                 mstr32 = Nothing
@@ -258,8 +263,14 @@ Partial Public Class cl_Ribbon
                 Return CType(cIconos(Icono & IIf(EnPopUp = True OrElse Tama = 0, "16", "")), Icon)
             End If
             If ArchivoZip.Entries.Contains(Icono) = False Then
-                Dim hIcon As IntPtr = New Bitmap(16, 16).GetHicon()
-                Dim ioi As Icon = Icon.FromHandle(hIcon)
+                Dim bmpVacio As New Bitmap(16, 16)
+                Dim hIcon As IntPtr = bmpVacio.GetHicon()
+                Dim ioi As Icon
+                Using icoTmp As Icon = Icon.FromHandle(hIcon)
+                    ioi = CType(icoTmp.Clone(), Icon)
+                End Using
+                prc_DestruyeIcono(hIcon)
+                bmpVacio.Dispose()
                 TimIconosSuma += TimIconos.ElapsedTicks
                 Return ioi
             End If
@@ -291,7 +302,11 @@ Partial Public Class cl_Ribbon
                 End If
             Else
                 Dim MiBitmap As New Bitmap(mstr)
-                ic = Icon.FromHandle(MiBitmap.GetHicon)
+                Dim hIco As IntPtr = MiBitmap.GetHicon
+                Using icoTmp As Icon = Icon.FromHandle(hIco)
+                    ic = CType(icoTmp.Clone(), Icon)
+                End Using
+                prc_DestruyeIcono(hIco)
                 MiBitmap.Dispose()
             End If
             mstr.Close()
@@ -306,6 +321,16 @@ Partial Public Class cl_Ribbon
             Return Nothing
         End Try
     End Function
+    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="DestroyIcon")>
+    Private Shared Function fnc_DestroyIcon(hIcon As IntPtr) As Boolean
+    End Function
+    Private Shared Sub prc_DestruyeIcono(hIcon As IntPtr)
+        ' Mono has no user32, so there the handle is left to the runtime.
+        Try
+            fnc_DestroyIcon(hIcon)
+        Catch ex As TypeLoadException
+        End Try
+    End Sub
     Private Sub prc_CerrarZIP()
         ArchivoZip.Close()
     End Sub

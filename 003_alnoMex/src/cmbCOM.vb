@@ -45,7 +45,7 @@ Public Class cmbCOM
         End Get
         Set(ByVal value As Dictionary(Of String, String))
             If value IsNot Nothing Then
-                m_DrawModeAntes = Me.DrawMode
+                If m_Colores Is Nothing Then m_DrawModeAntes = Me.DrawMode
                 Me.DrawMode = System.Windows.Forms.DrawMode.OwnerDrawFixed
                 m_Colores = value
             Else

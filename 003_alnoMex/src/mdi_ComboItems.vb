@@ -327,8 +327,8 @@ Public Class ComboItems
 
 
     Private Sub prc_DibujarLabel(ByVal sender As Object, ByVal e As PaintEventArgs)
-        e.Graphics.DrawLine(PenBorde, New Point(CInt(2 * vFactorPantalla.Width), CInt(e.ClipRectangle.Height - (1 * vFactorPantalla.Height))), _
-                                      New Point(CInt(e.ClipRectangle.Width - (2 * vFactorPantalla.Width)), CInt(e.ClipRectangle.Height - (1 * vFactorPantalla.Height))))
+        e.Graphics.DrawLine(PenBorde, New Point(CInt(2 * vFactorPantalla.Width), CInt(DirectCast(sender, Control).ClientRectangle.Height - (1 * vFactorPantalla.Height))), _
+                                      New Point(CInt(DirectCast(sender, Control).ClientRectangle.Width - (2 * vFactorPantalla.Width)), CInt(DirectCast(sender, Control).ClientRectangle.Height - (1 * vFactorPantalla.Height))))
 
         If MiCombo.EsBusquedaMenu And Visible Then
 
@@ -340,7 +340,7 @@ Public Class ComboItems
 
                 If FuenteNormal Is Nothing Then FuenteNormal = New Font(lbl.Font, FontStyle.Regular)
 
-                e.Graphics.DrawString(StringExtensions.Right(lbl.Tag.ToString, lbl.Tag.ToString.Length - 10), FuenteNormal, Brushes.Black, New RectangleF(10, e.ClipRectangle.Top + (11 * vFactorPantalla.Height), e.ClipRectangle.Width - (15 * vFactorPantalla.Width), e.ClipRectangle.Height - (5 * vFactorPantalla.Height)))
+                e.Graphics.DrawString(StringExtensions.Right(lbl.Tag.ToString, lbl.Tag.ToString.Length - 10), FuenteNormal, Brushes.Black, New RectangleF(10, lbl.ClientRectangle.Top + (11 * vFactorPantalla.Height), lbl.ClientRectangle.Width - (15 * vFactorPantalla.Width), lbl.ClientRectangle.Height - (5 * vFactorPantalla.Height)))
 
             End If
 
@@ -382,6 +382,11 @@ Public Class ComboItems
             MiCombo.prc_CierraItems()
 
             Application.RemoveMessageFilter(mf)
+
+            RemoveHandler mf.MouseDown, AddressOf prc_MouseDown
+            RemoveHandler mf.MouseUP, AddressOf prc_MouseUP
+            RemoveHandler mf.MouseMove, AddressOf prc_MouseMOVE
+            RemoveHandler mf.MouseWheel, AddressOf ComboItems_MouseWheel
 
             prc_RemoveHandlerEventos(Me)
 

@@ -413,9 +413,9 @@ Public Class txtCUE
         Set(ByVal Valor As Boolean)
             m_PermTexto = Valor
             If m_PermTexto Then
-                Me.MaxLength = 19
+                MyBase.MaxLength = 19
             Else
-                Me.MaxLength = 0
+                MyBase.MaxLength = 0
             End If
 
         End Set
@@ -603,10 +603,11 @@ Public Class txtCUE
 
 
         ' With the placeholder showing over an empty box, or with Multiline, the method returns
-        ' before the dots are stripped. MyBase.OnGotFocus is then never reached, so GotFocus
-        ' handlers are not raised.
+        ' before the dots are stripped. MyBase.OnGotFocus is called first, so GotFocus
+        ' handlers are still raised.
         If lblDES IsNot Nothing Then
             If (Me.Text = "" And lblDES.Visible) Or Multiline Then
+                MyBase.OnGotFocus(e)
                 Exit Sub
             End If
         End If
@@ -950,6 +951,9 @@ Public Class txtCUE
                             e.KeyCode <> Keys.NumPad4 And e.KeyCode <> Keys.NumPad5 And e.KeyCode <> Keys.NumPad6 And e.KeyCode <> Keys.NumPad7 And
                             e.KeyCode <> Keys.NumPad8 And e.KeyCode <> Keys.NumPad9 And e.KeyCode <> Keys.Back And e.KeyCode <> Keys.Enter _
                             And Not ((e.KeyCode = Keys.Delete Or e.KeyCode = Keys.OemPeriod Or e.KeyCode = Keys.Decimal) And m_ForzAgrup) Then
+                    e.SuppressKeyPress = True
+                    Beep()
+                ElseIf e.Shift Then
                     e.SuppressKeyPress = True
                     Beep()
                 ElseIf (e.KeyCode = Keys.Delete Or e.KeyCode = Keys.OemPeriod Or e.KeyCode = Keys.Decimal) And Text.Contains(".") Or

@@ -276,7 +276,7 @@ Partial Public Class txtTEX
 
     Protected Overrides Sub OnTextAlignChanged(ByVal e As System.EventArgs)
         MyBase.OnTextAlignChanged(e)
-        prc_MuestraDescripcion(True)
+        If Text = "" Then prc_MuestraDescripcion(True)
     End Sub
 
     'VALIDATED-----------------------------------------------------------------------------------
@@ -309,7 +309,7 @@ Partial Public Class txtTEX
             If Len(VSeg) = 11 Then
                 ' The check runs only when the text reads back as the same number after symbols
                 ' are stripped and Val parses it. Text with letters raises no error here.
-                If Trim(Val(fnc_FormateaXML(MyBase.Text))) = VSeg Then
+                If Trim(Val(fnc_FormateaXML(MyBase.Text))).PadLeft(Len(VSeg), "0") = VSeg Then
                     If fnc_ValidaNumSegSocial(VSeg, True) = False Then
                         If m_Label Is Nothing = False Then
                             m_Label.ForeColor = System.Drawing.Color.Red
@@ -328,7 +328,7 @@ Partial Public Class txtTEX
             End If
             Dim VSeg = Replace(MyBase.Text, "/", "")
             If Len(VSeg) = 12 Then
-                If Trim(Val(fnc_FormateaXML(MyBase.Text))) = VSeg Then
+                If Trim(Val(fnc_FormateaXML(MyBase.Text))).PadLeft(Len(VSeg), "0") = VSeg Then
                     If fnc_ValidaNumSegSocial(VSeg, False) = False Then
                         If m_Label Is Nothing = False Then
                             m_Label.ForeColor = System.Drawing.Color.Red
@@ -339,7 +339,7 @@ Partial Public Class txtTEX
             Else
                 ' Any other length that still reads as the same number is reported as wrong. Empty
                 ' text is not, because Val of it reads "0".
-                If Trim(Val(fnc_FormateaXML(MyBase.Text))) = VSeg Then
+                If Trim(Val(fnc_FormateaXML(MyBase.Text))).PadLeft(Len(VSeg), "0") = VSeg Then
                     If m_Label Is Nothing = False Then
                         m_Label.ForeColor = System.Drawing.Color.Red
                     End If

@@ -299,7 +299,8 @@ Partial Public Class cl_Ribbon
                 ' Names without ".png" are drawn as icons and the rest as images. Each image is
                 ' disposed after drawing and requested again on the next draw.
                 If Not Miop.Icono.Contains(".png") Then
-                    e.Graphics.DrawIcon(fnc_Icono(Miop.Icono, 0, Activo(Miop.Nombre), True), R)
+                    Dim Icono As Icon = fnc_Icono(Miop.Icono, 0, Activo(Miop.Nombre), True)
+                    If Icono IsNot Nothing Then e.Graphics.DrawIcon(Icono, R)
                 Else
                     Dim Icono = fnc_Imagen(Miop.Icono, 0, Activo(Miop.Nombre), True)
                     e.Graphics.DrawImage(Icono, R)

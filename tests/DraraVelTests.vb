@@ -59,6 +59,11 @@ Public Class DraraVelTests
     End Sub
 
     <Fact>
+    Public Sub Atajo_JuntaVariosModificadores()
+        Assert.Equal(Keys.Control Or Keys.Shift Or Keys.N, Ribbon.fnc_ShortCutKeys("Ctrl+Mayus+N"))
+    End Sub
+
+    <Fact>
     Public Sub ActivoTextoYVisiblePorID_CambianElItemVivo()
         Dim Boton As RibbonButton = Ribbon.OpcionMenu(111).Objeto
         Ribbon.Activo(111) = False

@@ -154,6 +154,7 @@ Public Class alnoMexTests
             Assert.Equal(DrawMode.OwnerDrawFixed, Combo.DrawMode)
             Llamar(Combo, "OnDrawItem", New DrawItemEventArgs(Grafico, Combo.Font, New Rectangle(0, 0, 200, 24), 0, DrawItemState.None))
             Assert.Equal(Color.Red.ToArgb, Imagen.GetPixel(10, 12).ToArgb)
+            Combo.Colores = New Dictionary(Of String, String) From {{"2", "65280"}}
             Combo.Colores = Nothing
             Assert.Equal(Antes, Combo.DrawMode)
         End Using
@@ -251,6 +252,7 @@ Public Class alnoMexTests
             Assert.True(Anulada(Keys.A))
             Assert.True(Anulada(Keys.OemPeriod))
             Assert.False(Anulada(Keys.D4))
+            Assert.True(Anulada(Keys.D4 Or Keys.Shift))
             Cuenta.Text = "43."
             Cuenta.SelectionStart = 3
             Assert.True(Anulada(Keys.Decimal))
@@ -304,7 +306,12 @@ Public Class alnoMexTests
             Llamar(Trabajador, "OnValidated", EventArgs.Empty)
             Trabajador.Text = "28ABC"
             Llamar(Trabajador, "OnValidated", EventArgs.Empty)
-            Assert.Equal({"La cuenta de cotización no es correcta", "El número de la Seguridad Social no es correcto"}, Errores)
+            ' Provinces 01 to 09 start with a zero.
+            Empresa.Text = "08123456700"
+            Llamar(Empresa, "OnValidated", EventArgs.Empty)
+            Trabajador.Text = "081234567800"
+            Llamar(Trabajador, "OnValidated", EventArgs.Empty)
+            Assert.Equal({"La cuenta de cotización no es correcta", "El número de la Seguridad Social no es correcto", "La cuenta de cotización no es correcta", "El número de la Seguridad Social no es correcto"}, Errores)
         End Using
     End Sub
 

@@ -1001,15 +1001,15 @@ Public Class Clase_ConectorContaSOL
         'V_Accion = True;  Sumar el importe del apunte
         'V_Accion = False; Restar el importe del apunte
         Dim R_Apu As New Collection
-        Dim V_Cue1 As String = " (DIAAPU=" & v_Dia & ") AND "
+        Dim V_CondDiario As String = " (DIAAPU=" & v_Dia & ") AND "
         Dim Fecha As Object = Format(V_Fec1, "mm/dd/yyyy")
         Dim SQLText As String
-        Dim V_Cue0 As String = ""
+        Dim V_CondCuenta As String = ""
         ' Apostrophes are doubled so the account can sit inside a quoted SQL literal.
-        If V_Cue = "" Then V_Cue0 = "" Else V_Cue0 = " (CUEAPU='" & Replace(V_Cue, "'", "''") & "') AND "
+        If V_Cue = "" Then V_CondCuenta = "" Else V_CondCuenta = " (CUEAPU='" & Replace(V_Cue, "'", "''") & "') AND "
 
         '---------//Leer Apunte en Curso//---------
-        SQLText = "SELECT * FROM F_APU WHERE " & V_Cue1 & V_Cue0 & " FECAPU=" & V_Fec1.FormatoSQL(True) _
+        SQLText = "SELECT * FROM F_APU WHERE " & V_CondDiario & V_CondCuenta & " FECAPU=" & V_Fec1.FormatoSQL(True) _
             & " AND ASIAPU=" & V_Asi1 & " AND ORDAPU=" & V_Ord & " ORDER BY DIAAPU, FECAPU, ASIAPU, ORDAPU ASC;"
 
         R_Apu = LeerRegSel(SQLText, Ubic, False)
@@ -1025,14 +1025,14 @@ Public Class Clase_ConectorContaSOL
     ''' show that side to be D or H.
     ''' </summary>
     Public Sub prc_SaldarApunte2(ByVal R_Apu As Collection, ByVal V_Accion As Boolean, ByVal Ubic As String, Optional ByVal V_Cue As String = "")
-        Dim V_Cue0 As String
+        Dim V_CondSaldos As String
         Dim V_Pos As Integer
         Dim V_Pos0 As Integer
-        Dim V_Asiento As Integer
-        Dim V_Accion2 As Integer
-        If V_Accion = True Then V_Accion2 = 1 Else V_Accion2 = -1
-        Dim R_Saldo1 As DataRow
-        Dim R_Saldo2 As DataTable
+        Dim V_Periodo As Integer
+        Dim V_Signo As Integer
+        If V_Accion = True Then V_Signo = 1 Else V_Signo = -1
+        Dim R_FilaSaldo As DataRow
+        Dim R_TablaSaldos As DataTable
         Dim V_SALISN As Boolean
 
         Dim FechaApunte As Date = R_Apu("FECAPU")
@@ -1041,13 +1041,13 @@ Public Class Clase_ConectorContaSOL
         ' matched by both date and entry number. Any other entry goes to its month, 1 to 12.
         ' Example: an ordinary entry dated in March, side D, amount 100, adds 100 to PD3SAL.
         If FechaApunte = Sesion.FechaAsientoApertura And AsientoApunte = Sesion.NumAsientoApertura Then
-            V_Asiento = 0
+            V_Periodo = 0
         ElseIf FechaApunte = Sesion.FechaAsientoRegularizacion And AsientoApunte = Sesion.NumAsientoRegularizacion Then
-            V_Asiento = 13
+            V_Periodo = 13
         ElseIf FechaApunte = Sesion.FechaAsientoCierre And AsientoApunte = Sesion.NumAsientoCierre Then
-            V_Asiento = 14
+            V_Periodo = 14
         Else
-            V_Asiento = Month(FechaApunte)
+            V_Periodo = Month(FechaApunte)
         End If
 
         '---------//Meter el saldo en el diario en curso//---------
@@ -1058,59 +1058,59 @@ Public Class Clase_ConectorContaSOL
         ' 1 to 4 of the format, account 43000001 updates 43000001, 4300, 430, 43 and 4. An empty
         ' account changes no balance.
         If R_Apu.Item("CUEAPU") <> "" Then
-            V_Cue0 = "DIASAL=" & R_Apu.Item("DIAAPU") & " AND ("
+            V_CondSaldos = "DIASAL=" & R_Apu.Item("DIAAPU") & " AND ("
             For V_Pos = R_Apu.Item("CUEAPU").ToString.Length To 1 Step -1
                 If Mid(Sesion.FormatoCuenta, V_Pos, 1) = "1" Or V_Pos = R_Apu.Item("CUEAPU").ToString.Length Then
-                    If Right(V_Cue0, 1) <> "(" Then V_Cue0 = V_Cue0 & " OR "
-                    V_Cue0 = V_Cue0 & "CUESAL='" & Replace(Left(R_Apu.Item("CUEAPU").ToString, V_Pos), "'", "''") & "' "
+                    If Right(V_CondSaldos, 1) <> "(" Then V_CondSaldos = V_CondSaldos & " OR "
+                    V_CondSaldos = V_CondSaldos & "CUESAL='" & Replace(Left(R_Apu.Item("CUEAPU").ToString, V_Pos), "'", "''") & "' "
                 End If
             Next
-            R_Saldo2 = New DataTable
+            R_TablaSaldos = New DataTable
             ' One query loads the balance rows of every level at once; each level is then picked
             ' from this table in memory.
-            R_Saldo2 = fnc_CargarDatos("SELECT * FROM F_SAL WHERE " & V_Cue0 & ");", Ubic)
+            R_TablaSaldos = fnc_CargarDatos("SELECT * FROM F_SAL WHERE " & V_CondSaldos & ");", Ubic)
 
             Dim ColSaldos As New Collection
 
             For V_Pos = R_Apu.Item("CUEAPU").ToString.Length To 1 Step -1
                 If Mid(Sesion.FormatoCuenta, V_Pos, 1) = "1" Or V_Pos = R_Apu.Item("CUEAPU").ToString.Length Then
-                    R_Saldo1 = Nothing
+                    R_FilaSaldo = Nothing
                     V_SALISN = False
 
-                    If R_Saldo2.Rows.Count > 0 Then
-                        R_Saldo1 = R_Saldo2.Select("CUESAL = '" & Replace(Left(R_Apu.Item("CUEAPU").ToString, V_Pos), "'", "''") & "'").FirstOrDefault
+                    If R_TablaSaldos.Rows.Count > 0 Then
+                        R_FilaSaldo = R_TablaSaldos.Select("CUESAL = '" & Replace(Left(R_Apu.Item("CUEAPU").ToString, V_Pos), "'", "''") & "'").FirstOrDefault
                     End If
                     ' No balance row exists yet for this level. It is created with all fifteen
                     ' periods of this side at 0, and the other side is zeroed by
                     ' prc_ComprobarSaldosNulos below.
-                    If IsNothing(R_Saldo1) = True Then
-                        R_Saldo1 = R_Saldo2.NewRow
-                        R_Saldo1.Item("CUESAL") = Left(R_Apu.Item("CUEAPU").ToString, V_Pos)
-                        R_Saldo1.Item("DIASAL") = R_Apu.Item("DIAAPU")
+                    If IsNothing(R_FilaSaldo) = True Then
+                        R_FilaSaldo = R_TablaSaldos.NewRow
+                        R_FilaSaldo.Item("CUESAL") = Left(R_Apu.Item("CUEAPU").ToString, V_Pos)
+                        R_FilaSaldo.Item("DIASAL") = R_Apu.Item("DIAAPU")
                         For V_Pos0 = 0 To 14
-                            R_Saldo1.Item("P" & R_Apu("D-HAPU") & V_Pos0 & "SAL") = 0
-                            R_Saldo1.Item("E" & R_Apu("D-HAPU") & V_Pos0 & "SAL") = 0
+                            R_FilaSaldo.Item("P" & R_Apu("D-HAPU") & V_Pos0 & "SAL") = 0
+                            R_FilaSaldo.Item("E" & R_Apu("D-HAPU") & V_Pos0 & "SAL") = 0
                         Next
                         V_SALISN = True
                     End If
-                    Dim Dato1, Dato2, Dato3, Dato4 As Object
-                    Dato1 = R_Saldo2.Columns.IndexOf("P" & R_Apu("D-HAPU") & V_Asiento & "SAL")
-                    Dato2 = IIf(IsDBNull(R_Saldo1.Item(Dato1)), 0, R_Saldo1.Item(Dato1))
-                    ' V_Accion2 is 1 or -1, so the same code adds or removes the line. A null
+                    Dim V_ColumnaP, V_SaldoP, V_ColumnaE, V_SaldoE As Object
+                    V_ColumnaP = R_TablaSaldos.Columns.IndexOf("P" & R_Apu("D-HAPU") & V_Periodo & "SAL")
+                    V_SaldoP = IIf(IsDBNull(R_FilaSaldo.Item(V_ColumnaP)), 0, R_FilaSaldo.Item(V_ColumnaP))
+                    ' V_Signo is 1 or -1, so the same code adds or removes the line. A null
                     ' period value counts as 0.
-                    R_Saldo1.Item(Dato1) = Dato2 + (R_Apu("IMPAPU") * V_Accion2)
-                    Dato3 = R_Saldo2.Columns.IndexOf("E" & R_Apu("D-HAPU") & V_Asiento & "SAL")
-                    Dato4 = IIf(IsDBNull(R_Saldo1.Item(R_Saldo2.Columns.IndexOf("E" & R_Apu("D-HAPU") & V_Asiento & "SAL"))) = True, 0, R_Saldo1.Item(R_Saldo2.Columns.IndexOf("E" & R_Apu("D-HAPU") & V_Asiento & "SAL")))
-                    R_Saldo1.Item(Dato3) = Dato4 + (R_Apu("IMEAPU") * V_Accion2)
-                    If V_SALISN = True Then R_Saldo2.Rows.Add(R_Saldo1)
+                    R_FilaSaldo.Item(V_ColumnaP) = V_SaldoP + (R_Apu("IMPAPU") * V_Signo)
+                    V_ColumnaE = R_TablaSaldos.Columns.IndexOf("E" & R_Apu("D-HAPU") & V_Periodo & "SAL")
+                    V_SaldoE = IIf(IsDBNull(R_FilaSaldo.Item(R_TablaSaldos.Columns.IndexOf("E" & R_Apu("D-HAPU") & V_Periodo & "SAL"))) = True, 0, R_FilaSaldo.Item(R_TablaSaldos.Columns.IndexOf("E" & R_Apu("D-HAPU") & V_Periodo & "SAL")))
+                    R_FilaSaldo.Item(V_ColumnaE) = V_SaldoE + (R_Apu("IMEAPU") * V_Signo)
+                    If V_SALISN = True Then R_TablaSaldos.Rows.Add(R_FilaSaldo)
 
 
                     ' Nulls become 0 on every row, so the row written has a number in all sixty
                     ' period columns.
-                    prc_ComprobarSaldosNulos(R_Saldo2)
+                    prc_ComprobarSaldosNulos(R_TablaSaldos)
                     ' One collection per level; all of them are written together after the loop,
                     ' keyed by account and journal.
-                    ColSaldos.Add(fnc_DataRowAColeccion(R_Saldo2, R_Saldo1))
+                    ColSaldos.Add(fnc_DataRowAColeccion(R_TablaSaldos, R_FilaSaldo))
                 End If
             Next
             If ColSaldos.Count > 0 Then
@@ -1384,13 +1384,13 @@ Public Class Clase_ConectorContaSOL
                         prc_Campo2(R_IVR, "NSUIVR", Linea, True)
                     End If
 
-                    ' Linea2 goes to the ten-field check, so Linea itself still starts at the
+                    ' LineaPosicion4 goes to the ten-field check, so Linea itself still starts at the
                     ' first breakdown field when the values are read below.
-                    Dim Linea2 As String = Linea.Clone
+                    Dim LineaPosicion4 As String = Linea.Clone
                     ' F_PIR position 4 is read only when at least one of the ten fields below is
                     ' not "0,00". Otherwise those fields are never consumed and position 5 is not
                     ' looked at either.
-                    If fnc_ComprobarDecimalACero(Linea2) = True Then
+                    If fnc_ComprobarDecimalACero(LineaPosicion4) = True Then
                         NuevaFila2 = False
                         Dim R_PIR2 As DataRow = Tabla2.Rows.Find({CodigoMaestro, 4})
                         If IsNothing(R_PIR2) Then
@@ -1433,8 +1433,8 @@ Public Class Clase_ConectorContaSOL
 
                         ' Linea has now moved past the position 4 fields, so this copy checks the
                         ' next ten fields, for position 5.
-                        Dim Linea3 As String = Linea.Clone
-                        If fnc_ComprobarDecimalACero(Linea3) = True Then
+                        Dim LineaPosicion5 As String = Linea.Clone
+                        If fnc_ComprobarDecimalACero(LineaPosicion5) = True Then
                             NuevaFila2 = False
                             R_PIR2 = Tabla2.Rows.Find({CodigoMaestro, 5})
                             If IsNothing(R_PIR2) Then
@@ -1754,11 +1754,11 @@ Public Class Clase_ConectorContaSOL
                     End If
 
 
-                    ' Linea2 goes to the ten-field check, so Linea still starts at the first
+                    ' LineaPosicion4 goes to the ten-field check, so Linea still starts at the first
                     ' breakdown field. F_PIS position 4 is read only when one of the ten is not
                     ' "0,00", and position 5 only after that.
-                    Dim Linea2 As String = Linea.Clone
-                    If fnc_ComprobarDecimalACero(Linea2) = True Then
+                    Dim LineaPosicion4 As String = Linea.Clone
+                    If fnc_ComprobarDecimalACero(LineaPosicion4) = True Then
                         NuevaFila2 = False
                         Dim R_PIS2 As DataRow = Tabla2.Rows.Find({CodigoMaestro, 4})
                         If IsNothing(R_PIS2) Then
@@ -1798,8 +1798,8 @@ Public Class Clase_ConectorContaSOL
                             End If
                         End If
 
-                        Dim Linea3 As String = Linea.Clone
-                        If fnc_ComprobarDecimalACero(Linea3) = True Then
+                        Dim LineaPosicion5 As String = Linea.Clone
+                        If fnc_ComprobarDecimalACero(LineaPosicion5) = True Then
                             NuevaFila2 = False
                             R_PIS2 = Tabla2.Rows.Find({CodigoMaestro, 5})
                             If IsNothing(R_PIS2) Then

@@ -441,13 +441,13 @@ Public Class Clase_ConfigXML
     ''' Removes the first direct child of the root with that name and always saves. When none
     ''' exists, RemoveChild(Nothing) throws and False is returned.
     ''' </summary>
-    Public Function BorrarRegistroXML(ByVal NodoElminar As String) As Boolean
+    Public Function BorrarRegistroXML(ByVal NodoEliminar As String) As Boolean
 
         Dim lContador As Integer = 0
 
         prc_Leer()
         Try
-            configXml.SelectSingleNode("configuration").RemoveChild(configXml.SelectSingleNode(configuration & NodoElminar))
+            configXml.SelectSingleNode("configuration").RemoveChild(configXml.SelectSingleNode(configuration & NodoEliminar))
             prc_Guardar()
             Return True
         Catch ex As Exception
@@ -549,13 +549,13 @@ Public Class Clase_ConfigXML
             If NodoPadreSeccion Is Nothing Then
                 Dim splNodo() = NodoPadre.Split("/"c)
                 Dim xNO = configXml.SelectSingleNode("configuration")
-                For Each Pato As String In splNodo
+                For Each Segmento As String In splNodo
                     ' A segment equal to the current node's name is not descended into; this skips
                     ' a leading "configuration" in NodoPadre.
-                    If xNO.Name <> Pato Then
-                        Dim xP As XmlNode = xNO.SelectSingleNode(Pato)
+                    If xNO.Name <> Segmento Then
+                        Dim xP As XmlNode = xNO.SelectSingleNode(Segmento)
                         If xP Is Nothing Then
-                            xP = configXml.CreateNode(XmlNodeType.Element, Pato, "")
+                            xP = configXml.CreateNode(XmlNodeType.Element, Segmento, "")
                             xNO.AppendChild(xP)
 
                         End If

@@ -174,7 +174,7 @@ Partial Public Class MantenimientoAccess
     Public Shared Function fnc_CreaDeleteCommand(ByVal Tabla As String, ByVal DbTabla As DataTable, ByVal Ubicacion As String) As OleDbCommand
         Dim Contador As Integer
         Dim SqlTexto As String = ""
-        Dim LiSQLComm As OleDbCommand
+        Dim ComandoBorrado As OleDbCommand
 
         For Contador = 0 To DbTabla.PrimaryKey.Count - 1
             SqlTexto &= "([" & DbTabla.PrimaryKey(Contador).ColumnName & "] = @" & DbTabla.PrimaryKey(Contador).ColumnName & ") AND "
@@ -184,16 +184,16 @@ Partial Public Class MantenimientoAccess
         ' and Left gets a negative length and throws. Keys DIAAPU and ASIAPU give "DELETE FROM
         ' F_APU WHERE ([DIAAPU] = @DIAAPU) AND ([ASIAPU] = @ASIAPU) ;" once the trailing "AND " is
         ' cut.
-        LiSQLComm = New OleDbCommand("DELETE FROM " & Tabla & " WHERE " & Left(SqlTexto, SqlTexto.Length - 4) & ";", Conexion(fnc_NumeroConn(Ubicacion)))
+        ComandoBorrado = New OleDbCommand("DELETE FROM " & Tabla & " WHERE " & Left(SqlTexto, SqlTexto.Length - 4) & ";", Conexion(fnc_NumeroConn(Ubicacion)))
 
         For Contador2 As Integer = 0 To DbTabla.PrimaryKey.Count - 1
             ' OLE DB binds parameters by position, not by the @ name, so they are added in the
             ' same PrimaryKey order used to build the WHERE text. SourceColumn lets Update take
             ' each value from the row being deleted.
-            LiSQLComm.Parameters.Add("@" & DbTabla.PrimaryKey(Contador2).ColumnName, fnc_OleDBType(DbTabla.PrimaryKey(Contador2)), 0, DbTabla.PrimaryKey(Contador2).ColumnName)
+            ComandoBorrado.Parameters.Add("@" & DbTabla.PrimaryKey(Contador2).ColumnName, fnc_OleDBType(DbTabla.PrimaryKey(Contador2)), 0, DbTabla.PrimaryKey(Contador2).ColumnName)
         Next
 
-        Return LiSQLComm
+        Return ComandoBorrado
     End Function
 
     Public Shared Function fnc_OleDBType(ByVal columna As DataColumn) As OleDbType
@@ -296,7 +296,7 @@ Partial Public Class MantenimientoAccess
         Dim Dat_Mod As OleDbDataAdapter = Nothing
         Dim Builder As OleDbCommandBuilder = Nothing
         Dim Tabla As DataTable = Nothing
-        Dim Registr As DataRow = Nothing
+        Dim FilaApunte As DataRow = Nothing
         Dim Nuevo As Boolean = True
         Dim SQL As String
         Dim Abrir As Boolean = True
@@ -349,7 +349,7 @@ Partial Public Class MantenimientoAccess
                         Registro.Add(1, "ORDAPU")
                     End If
                 End If
-                Registr = Tabla.NewRow()
+                FilaApunte = Tabla.NewRow()
 
             Case VariablesGenerales.eAcciones.Modificar
 
@@ -366,10 +366,10 @@ Partial Public Class MantenimientoAccess
                 ' A Modificar call whose line isn't found falls through to inserting a new row
                 ' with these values.
                 If Tabla.Rows.Count > 0 Then
-                    Registr = Tabla.Rows(0)
+                    FilaApunte = Tabla.Rows(0)
                     Nuevo = False
                 Else
-                    Registr = Tabla.NewRow()
+                    FilaApunte = Tabla.NewRow()
                 End If
         End Select
 
@@ -379,13 +379,13 @@ Partial Public Class MantenimientoAccess
         For NumColup As Integer = 0 To Tabla.Columns.Count - 1
 
             If Registro.Contains(Tabla.Columns.Item(NumColup).ColumnName) Then
-                Registr(Tabla.Columns.Item(NumColup).ColumnName) = Registro(Tabla.Columns.Item(NumColup).ColumnName)
+                FilaApunte(Tabla.Columns.Item(NumColup).ColumnName) = Registro(Tabla.Columns.Item(NumColup).ColumnName)
             Else
-                Registr(Tabla.Columns.Item(NumColup).ColumnName) = fnc_ValorNuloDB(Tabla.Columns.Item(NumColup).DataType.ToString)
+                FilaApunte(Tabla.Columns.Item(NumColup).ColumnName) = fnc_ValorNuloDB(Tabla.Columns.Item(NumColup).DataType.ToString)
             End If
         Next
 
-        If Nuevo Then Tabla.Rows.Add(Registr)
+        If Nuevo Then Tabla.Rows.Add(FilaApunte)
 
         Dat_Mod.Update(Tabla)
         EscribirApunte = True

@@ -158,7 +158,7 @@ ErrControlError:
     ''' Parses a SELECT with LEFT JOINs and records the join fields of each subtable in SubTablas.
     ''' It also rewrites Seleccion so those fields are selected too.
     ''' </summary>
-    Private Shared Sub prc_InicilizaControlNulos1(ByRef Seleccion As String, ByRef TablaPpal As String, ByVal SubTablas As Collection)
+    Private Shared Sub prc_InicializaControlNulos1(ByRef Seleccion As String, ByRef TablaPpal As String, ByVal SubTablas As Collection)
 
         Dim i As Integer
         Dim j As Integer
@@ -170,7 +170,7 @@ ErrControlError:
 
         Dim Subtabla As String
         Dim CamposSubTabla As Collection
-        Dim Colleccion As Collection
+        Dim DatosSubTabla As Collection
         Dim CamposTablaPpal As String
         Dim CamposSubTabla1 As String
         Dim CamposSubTabla2 As String
@@ -261,15 +261,15 @@ ErrControlError:
                     ' Subtables are keyed by alias if there is one, otherwise by table name, so a
                     ' table joined twice under different aliases gets separate entries.
                     If Not SubTablas.Contains(y) Then
-                        Colleccion = New Collection
+                        DatosSubTabla = New Collection
 
-                        Colleccion.Add(Subtabla.Substring(2), "SUBTABLA")
-                        Colleccion.Add(x, "ALIAS")
+                        DatosSubTabla.Add(Subtabla.Substring(2), "SUBTABLA")
+                        DatosSubTabla.Add(x, "ALIAS")
 
                         CamposSubTabla = New Collection
-                        Colleccion.Add(CamposSubTabla, "CAMPOS_SUBTABLA") ' campos de la subtabla
+                        DatosSubTabla.Add(CamposSubTabla, "CAMPOS_SUBTABLA") ' campos de la subtabla
 
-                        SubTablas.Add(Colleccion, y)
+                        SubTablas.Add(DatosSubTabla, y)
                     Else
                         If x = "" Then
                             y = Subtabla.Substring(2)
@@ -277,8 +277,8 @@ ErrControlError:
                             y = x.Substring(2)
                         End If
 
-                        Colleccion = SubTablas.Item(y)
-                        CamposSubTabla = Colleccion.Item("CAMPOS_SUBTABLA")
+                        DatosSubTabla = SubTablas.Item(y)
+                        CamposSubTabla = DatosSubTabla.Item("CAMPOS_SUBTABLA")
                     End If
 
                     If Not CamposSubTabla.Contains("CAMPOTABLAPPAL") Then
@@ -331,23 +331,23 @@ ErrControlError:
         ' Pass 1 appends the subtable fields and pass 2 the main-table fields of each join
         ' condition, so both sides of every LEFT JOIN can be read from the row.
         For kk = 1 To 2
-            For Each Colleccion In SubTablas
+            For Each DatosSubTabla In SubTablas
                 ' Each field collection holds one pair under fixed keys, so Count - 1 is 1 and the
                 ' body runs once per subtable.
-                kkk = Colleccion.Item("CAMPOS_SUBTABLA").COUNT - 1
+                kkk = DatosSubTabla.Item("CAMPOS_SUBTABLA").COUNT - 1
                 For j = 1 To kkk
-                    CamposSubTabla = Colleccion.Item("CAMPOS_SUBTABLA") 'Campos de tablas externas
+                    CamposSubTabla = DatosSubTabla.Item("CAMPOS_SUBTABLA") 'Campos de tablas externas
                     If kk = 1 Then
                         Campo = CamposSubTabla.Item("CAMPOSUBTABLA")
                     Else
                         Campo = CamposSubTabla.Item("CAMPOTABLAPPAL")
                     End If
-                    If kk = 1 AndAlso Colleccion.Item("ALIAS") <> "" Then
+                    If kk = 1 AndAlso DatosSubTabla.Item("ALIAS") <> "" Then
                         ' An aliased subtable field is renamed with AS so the result column
-                        ' carries the alias. prc_InicilizaControlNulos2 builds the same name to
+                        ' carries the alias. prc_InicializaControlNulos2 builds the same name to
                         ' look it up.
-                        Campo = Colleccion.Item("ALIAS") & "." & Campo & " AS " &
-                            Campo.Replace(Colleccion.Item("SUBTABLA"), Colleccion.Item("ALIAS").SUBSTRING(2))
+                        Campo = DatosSubTabla.Item("ALIAS") & "." & Campo & " AS " &
+                            Campo.Replace(DatosSubTabla.Item("SUBTABLA"), DatosSubTabla.Item("ALIAS").SUBSTRING(2))
                     Else
                         Igual = False
                         If kk = 2 Then
@@ -438,27 +438,27 @@ ErrControlError:
     ''' Stores under SUBTABLAESNULL whether each subtable's join field is null in the current row. A
     ''' null on the subtable side is how a LEFT JOIN shows that no row matched.
     ''' </summary>
-    Private Shared Sub prc_InicilizaControlNulos2(ByVal TablaPpal As String, ByVal SubTablas As Collection, ByVal Sqlda As OleDbDataReader)
+    Private Shared Sub prc_InicializaControlNulos2(ByVal TablaPpal As String, ByVal SubTablas As Collection, ByVal Sqlda As OleDbDataReader)
 
         Dim j As Integer
         Dim k As Integer
         Dim Subtabla As String
         Dim Campo As String
-        Dim Colleccion As Collection
+        Dim DatosSubTabla As Collection
         Dim CamposSubTabla As Collection
 
-        For Each Colleccion In SubTablas
-            Subtabla = Colleccion.Item("SUBTABLA")
-            k = Colleccion.Item("CAMPOS_SUBTABLA").COUNT - 1
+        For Each DatosSubTabla In SubTablas
+            Subtabla = DatosSubTabla.Item("SUBTABLA")
+            k = DatosSubTabla.Item("CAMPOS_SUBTABLA").COUNT - 1
             For j = 1 To k
 
-                CamposSubTabla = Colleccion.Item("CAMPOS_SUBTABLA")
+                CamposSubTabla = DatosSubTabla.Item("CAMPOS_SUBTABLA")
                 Campo = CamposSubTabla.Item("CAMPOSUBTABLA")
-                If Colleccion.Item("ALIAS") <> "" Then
-                    Campo = Campo.Replace(Colleccion.Item("SUBTABLA"), Colleccion.Item("ALIAS").SUBSTRING(2))
+                If DatosSubTabla.Item("ALIAS") <> "" Then
+                    Campo = Campo.Replace(DatosSubTabla.Item("SUBTABLA"), DatosSubTabla.Item("ALIAS").SUBSTRING(2))
                 End If
 
-                Colleccion.Add(TypeOf Sqlda.Item(Campo) Is DBNull, "SUBTABLAESNULL")
+                DatosSubTabla.Add(TypeOf Sqlda.Item(Campo) Is DBNull, "SUBTABLAESNULL")
             Next
         Next
 

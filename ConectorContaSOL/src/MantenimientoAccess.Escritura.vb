@@ -628,13 +628,11 @@ Partial Public Class MantenimientoAccess
         ' Ejemplo: fnc_ContarDecimales(0.15)  Retorna 2
 
         Dim NumCad As String
-        Dim Val As Decimal
         Dim PosP As Integer
 
         ' Trailing zeros are removed so that only significant decimals are counted. Example:
         ' 12.50 counts 1.
-        Val = Numero
-        NumCad = Str(Val).TrimEnd("0"c)
+        NumCad = Str(Numero).TrimEnd("0"c)
 
         PosP = NumCad.LastIndexOf(".")
 

@@ -434,13 +434,13 @@ Partial Public Class MantenimientoAccess
 
         n += 1
         If EstoyEnCierreCon Then
-            Dim tim As System.Diagnostics.Stopwatch = New Stopwatch
-            tim.Start()
+            Dim Espera As System.Diagnostics.Stopwatch = New Stopwatch
+            Espera.Start()
             ' Keeps the message loop running for up to 3000 ms while the pending close finishes.
             ' The flag is cleared even when the wait runs out before the state reaches Closed.
             Do
                 Application.DoEvents()
-            Loop Until V_EstadoConexion(IndConexion) = ConnectionState.Closed Or tim.ElapsedMilliseconds > 3000
+            Loop Until V_EstadoConexion(IndConexion) = ConnectionState.Closed Or Espera.ElapsedMilliseconds > 3000
             RutinasControlFormularios.prc_DuermeAplicacion(20)
             EstoyEnCierreCon = False
         End If
@@ -645,9 +645,9 @@ Partial Public Class MantenimientoAccess
         Dim ORegistro As New OleDbCommand(Seleccion, Conexion(fnc_NumeroConn(Ubicacion)))
         If EnTransaccion() Then ORegistro.Transaction = ActualTransaccion
         Dim Seleccion1 As String = Seleccion
-        ' The command text is already fixed, so whatever prc_InicilizaControlNulos1 does with
+        ' The command text is already fixed, so whatever prc_InicializaControlNulos1 does with
         ' Seleccion1 does not change the query that runs.
-        prc_InicilizaControlNulos1(Seleccion1, NomTabla, ColCamposTablas)
+        prc_InicializaControlNulos1(Seleccion1, NomTabla, ColCamposTablas)
 
         Dim dr As OleDbDataReader = Nothing
         Try
@@ -655,7 +655,7 @@ Partial Public Class MantenimientoAccess
             dr = ORegistro.ExecuteReader()
             If dr.HasRows Then
                 dr.Read()
-                prc_InicilizaControlNulos2(NomTabla, ColCamposTablas, dr)
+                prc_InicializaControlNulos2(NomTabla, ColCamposTablas, dr)
 
                 For i As Integer = 0 To dr.FieldCount - 1
                     NombreCol = dr.GetName(i)

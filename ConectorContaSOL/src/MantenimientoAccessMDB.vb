@@ -51,9 +51,9 @@ Public Class MantenimientoAccessMDB
     ' Another open is in progress. Spin for 150 ms and reuse its connection if it has opened;
     ' otherwise fall through and open again.
     If EstoyEnApertura Then
-      Dim Cuenta As New Stopwatch
-      Cuenta.Start()
-      Do While Cuenta.ElapsedMilliseconds < 150
+      Dim Espera As New Stopwatch
+      Espera.Start()
+      Do While Espera.ElapsedMilliseconds < 150
       Loop
       If V_EstadoConexion = ConnectionState.Open Then
         EstoyEnApertura = False
@@ -154,11 +154,11 @@ Public Class MantenimientoAccessMDB
 
 
           'Esto es para eliminar el fichero LDB 
-          Dim tim2 As New Stopwatch
-          tim2.Start()
+          Dim Espera As New Stopwatch
+          Espera.Start()
           Do
             Application.DoEvents()
-          Loop Until tim2.ElapsedMilliseconds > 30
+          Loop Until Espera.ElapsedMilliseconds > 30
         End If
       End If
       ' Clears the flag set by the timer tick. On an exception the flag stays set.
@@ -623,11 +623,11 @@ Public Class MantenimientoAccessMDB
     ' Waits at most 3000 ms for the timer's close, pumping messages meanwhile, then clears the
     ' flag whether or not the close finished.
     If EstoyEnCierreCon Then
-      Dim tim2 As New Stopwatch
-      tim2.Start()
+      Dim Espera As New Stopwatch
+      Espera.Start()
       Do
         Application.DoEvents()
-      Loop Until V_EstadoConexion = ConnectionState.Closed Or tim2.ElapsedMilliseconds > 3000
+      Loop Until V_EstadoConexion = ConnectionState.Closed Or Espera.ElapsedMilliseconds > 3000
       RutinasControlFormularios.prc_DuermeAplicacion(20)
       EstoyEnCierreCon = False
     End If

@@ -299,13 +299,13 @@ Err_Rtn:
             ValCampos(5) = ValCampo6
         End If
 
-        Dim IsOpen As Boolean
+        Dim AbrioConexion As Boolean
 
         MantenerConexion = True
 
-        IsOpen = True
+        AbrioConexion = True
         If Not (Conexion Is Nothing) AndAlso Not V_EstadoConexion = ConnectionState.Closed AndAlso Conexion.Database.ToUpper = Ubicacion.ToUpper Then
-            IsOpen = False
+            AbrioConexion = False
         Else
             If Not fnc_AbreConexionBBDD(Ubicacion, 1) Then
                 Return False
@@ -402,14 +402,14 @@ Err_Rtn:
     ''' </summary>
     Public Shared Function fnc_PropiedadesCampos(Tabla As String, Ubicacion As String, Campos() As String) As Collection
 
-        Dim IsOpen As Boolean
+        Dim AbrioConexion As Boolean
         Static Reintentando As Boolean
 
         MantenerConexion = True
 
-        IsOpen = True
+        AbrioConexion = True
         If Not (Conexion Is Nothing) AndAlso Not V_EstadoConexion = ConnectionState.Closed AndAlso Conexion.Database.ToUpper = Ubicacion.ToUpper Then
-            IsOpen = False
+            AbrioConexion = False
         Else
             If Not fnc_AbreConexionBBDD(Ubicacion, 1) Then
                 ' A failed connection yields an empty Collection, not Nothing.
@@ -421,7 +421,7 @@ Err_Rtn:
             fnc_PropiedadesCampos = New Collection
 
             Dim Proyeccion As DataTable
-            Dim Org As Collection
+            Dim PropiedadesCampo As Collection
             Dim Campo As String
             Dim ListaCampos() As String
             ' Primary key columns come first and the requested fields follow, with duplicates
@@ -457,21 +457,21 @@ Err_Rtn:
                     If Campo = Proyeccion.Rows(j)("COLUMN_NAME") Then
                         'Si el campo está entre las claves primarias lo marcamos como esclavo
 
-                        Org = New Collection
-                        Org.Add(False, "ESCLAVE")
+                        PropiedadesCampo = New Collection
+                        PropiedadesCampo.Add(False, "ESCLAVE")
 
-                        Org.Add(Proyeccion.Rows(j)("COLUMN_NAME"), "NOMBRE")
-                        Org.Add(Proyeccion.Rows(j)("COLUMN_DEFAULT"), "VALORDEFECTO")
+                        PropiedadesCampo.Add(Proyeccion.Rows(j)("COLUMN_NAME"), "NOMBRE")
+                        PropiedadesCampo.Add(Proyeccion.Rows(j)("COLUMN_DEFAULT"), "VALORDEFECTO")
 
                         ' Maps the SQL Server type name to a TypeCode. Binary and image types
                         ' count as Byte, and any type not listed becomes Object.
                         Select Case Proyeccion.Rows(j)("DATA_TYPE").ToString.ToLower
                             Case SqlDbType.BigInt.ToString.ToLower
-                                Org.Add(TypeCode.Int64, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.Int64, "TIPODATO")
                             Case SqlDbType.Int.ToString.ToLower
-                                Org.Add(TypeCode.Int32, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.Int32, "TIPODATO")
                             Case SqlDbType.SmallInt.ToString.ToLower
-                                Org.Add(TypeCode.Int16, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.Int16, "TIPODATO")
 
                             Case SqlDbType.Binary.ToString.ToLower,
                                 SqlDbType.TinyInt.ToString.ToLower,
@@ -479,10 +479,10 @@ Err_Rtn:
                                 SqlDbType.Image.ToString.ToLower,
                                 SqlDbType.Timestamp.ToString.ToLower
 
-                                Org.Add(TypeCode.Byte, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.Byte, "TIPODATO")
 
                             Case SqlDbType.Bit.ToString.ToLower
-                                Org.Add(TypeCode.Boolean, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.Boolean, "TIPODATO")
 
                             Case SqlDbType.Char.ToString.ToLower,
                                 SqlDbType.NChar.ToString.ToLower,
@@ -491,19 +491,19 @@ Err_Rtn:
                                 SqlDbType.Text.ToString.ToLower,
                                 SqlDbType.VarChar.ToString.ToLower
 
-                                Org.Add(TypeCode.String, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.String, "TIPODATO")
 
                             Case SqlDbType.Decimal.ToString.ToLower,
                                 SqlDbType.Money.ToString.ToLower,
                                 SqlDbType.SmallMoney.ToString.ToLower
 
-                                Org.Add(TypeCode.Decimal, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.Decimal, "TIPODATO")
 
                             Case SqlDbType.Float.ToString.ToLower
-                                Org.Add(TypeCode.Double, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.Double, "TIPODATO")
 
                             Case SqlDbType.Real.ToString.ToLower
-                                Org.Add(TypeCode.Single, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.Single, "TIPODATO")
 
                             Case SqlDbType.Date.ToString.ToLower,
                                 SqlDbType.DateTime.ToString.ToLower,
@@ -511,22 +511,22 @@ Err_Rtn:
                                 SqlDbType.DateTimeOffset.ToString.ToLower,
                                 SqlDbType.SmallDateTime.ToString.ToLower,
                                 SqlDbType.Time.ToString.ToLower
-                                Org.Add(TypeCode.DateTime, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.DateTime, "TIPODATO")
                             Case Else
-                                Org.Add(TypeCode.Object, "TIPODATO")
+                                PropiedadesCampo.Add(TypeCode.Object, "TIPODATO")
                         End Select
 
                         ' LONGITUDMAX carries the column length only for text types; every other
                         ' type gets 0.
-                        Select Case CType(Org("TIPODATO"), TypeCode)
+                        Select Case CType(PropiedadesCampo("TIPODATO"), TypeCode)
 
                             Case TypeCode.String
-                                Org.Add(Proyeccion.Rows(j)("CHARACTER_MAXIMUM_LENGTH"), "LONGITUDMAX")
+                                PropiedadesCampo.Add(Proyeccion.Rows(j)("CHARACTER_MAXIMUM_LENGTH"), "LONGITUDMAX")
                             Case Else
-                                Org.Add(0, "LONGITUDMAX")
+                                PropiedadesCampo.Add(0, "LONGITUDMAX")
                         End Select
 
-                        fnc_PropiedadesCampos.Add(Org, Campo)
+                        fnc_PropiedadesCampos.Add(PropiedadesCampo, Campo)
                         Exit For
                     End If
                 Next
@@ -534,14 +534,14 @@ Err_Rtn:
 
             'Ahora damos el campo ESCLAVE a True
             If Not CamposClaves Is Nothing Then
-                ' Org is the same object stored in the result, so replacing its ESCLAVE marks the
+                ' PropiedadesCampo is the same object stored in the result, so replacing its ESCLAVE marks the
                 ' key there too.
                 For Each Campo In CamposClaves
 
                     If fnc_PropiedadesCampos.Contains(Campo) Then
-                        Org = fnc_PropiedadesCampos.Item(Campo)
-                        Org.Remove("ESCLAVE")
-                        Org.Add(True, "ESCLAVE")
+                        PropiedadesCampo = fnc_PropiedadesCampos.Item(Campo)
+                        PropiedadesCampo.Remove("ESCLAVE")
+                        PropiedadesCampo.Add(True, "ESCLAVE")
                     End If
 
                 Next
@@ -576,16 +576,16 @@ Err_Rtn:
     ''' <param name="Ubicacion">Ubcación</param>
     Public Shared Function fnc_ObtenerClaves(Tabla As String, Ubicacion As String) As String()
 
-        Dim IsOpen As Boolean
+        Dim AbrioConexion As Boolean
         Dim Result(-1) As String
         Dim I As Integer
         Dim Lista As String
         Dim Primarias As Generic.Dictionary(Of String, Long)
         Static Reintentando As Boolean
 
-        IsOpen = True
+        AbrioConexion = True
         If Not (Conexion Is Nothing) AndAlso Not V_EstadoConexion = ConnectionState.Closed AndAlso Conexion.Database.ToUpper = Ubicacion.ToUpper Then
-            IsOpen = False
+            AbrioConexion = False
         Else
             If Not fnc_AbreConexionBBDD(Ubicacion, 1) Then
                 Return New String() {}
@@ -662,12 +662,12 @@ Err_Rtn:
     Public Shared Function fnc_CargarDatos(SentenciaSql As String, Ubicacion As String) As DataTable
 
         Dim Resultado As New DataTable
-        Dim IsOpen As Boolean
+        Dim AbrioConexion As Boolean
         Static Reintentando As Boolean
 
-        IsOpen = True
+        AbrioConexion = True
         If Not (Conexion Is Nothing) AndAlso Not V_EstadoConexion = ConnectionState.Closed AndAlso Conexion.Database.ToUpper = Ubicacion.ToUpper Then
-            IsOpen = False
+            AbrioConexion = False
         Else
             If Not fnc_AbreConexionBBDD(Ubicacion, 1) Then
                 Return Resultado
@@ -675,15 +675,15 @@ Err_Rtn:
         End If
 
         Try
-            Dim Org As SqlClient.SqlCommand
-            Dim Org3 As SqlClient.SqlDataAdapter
-            Org = New SqlClient.SqlCommand(SentenciaSql, Conexion)
-            If EnTransaccion Then Org.Transaction = ActualTransaccion
-            Org3 = New SqlClient.SqlDataAdapter(Org)
+            Dim Comando As SqlClient.SqlCommand
+            Dim Adaptador As SqlClient.SqlDataAdapter
+            Comando = New SqlClient.SqlCommand(SentenciaSql, Conexion)
+            If EnTransaccion Then Comando.Transaction = ActualTransaccion
+            Adaptador = New SqlClient.SqlDataAdapter(Comando)
 
             ' On any error other than a first InvalidOperationException the same table is returned,
             ' possibly empty.
-            Org3.Fill(Resultado)
+            Adaptador.Fill(Resultado)
 
             fnc_CargarDatos = Resultado
 

@@ -18,7 +18,7 @@ Partial Public Class MantenimientoSQLServer
     ''' returns the main table in TablaPpal. SubTablas is filled keyed by alias, or by table name
     ''' without its first two characters. Each entry holds SUBTABLA, ALIAS and CAMPOS_SUBTABLA.
     ''' </summary>
-    Private Shared Sub prc_InicilizaControlNulos1(ByRef Seleccion As String, ByRef TablaPpal As String, ByVal SubTablas As Collection)
+    Private Shared Sub prc_InicializaControlNulos1(ByRef Seleccion As String, ByRef TablaPpal As String, ByVal SubTablas As Collection)
         Dim WizQuery As Collection
         Dim WizQuery2 As Collection
         Dim j As Integer
@@ -229,7 +229,7 @@ Partial Public Class MantenimientoSQLServer
 
                     If WizQuery("ALIAS") <> "" Then
                         ' The field is read through the alias and renamed with the alias in place
-                        ' of the table name. prc_InicilizaControlNulos2 looks the column up by
+                        ' of the table name. prc_InicializaControlNulos2 looks the column up by
                         ' that same renamed name.
                         wvtxtCampos = WizQuery("ALIAS") & "." & wvtxtCampos & " AS " & wvtxtCampos.Replace(WizQuery("SUBTABLA"), WizQuery("ALIAS").SUBSTRING(2))
                     Else
@@ -328,7 +328,7 @@ Partial Public Class MantenimientoSQLServer
 
     End Sub
 
-    Private Shared Sub prc_InicilizaControlNulos2(ByVal TablaPpal As String, ByVal SubTablas As Collection, ByVal Sqlda As SqlDataReader)
+    Private Shared Sub prc_InicializaControlNulos2(ByVal TablaPpal As String, ByVal SubTablas As Collection, ByVal Sqlda As SqlDataReader)
         Dim WizQuery As Collection
         Dim WCampos As Integer
         Dim i As Integer

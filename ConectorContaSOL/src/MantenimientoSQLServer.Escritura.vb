@@ -85,20 +85,20 @@ Partial Public Class MantenimientoSQLServer
 
         ' Si ya tengo la conexion abierta no es necesario abrirla de nuevo
 
-        Dim AbrirConxion As Boolean = True
+        Dim AbrirConexion As Boolean = True
 
         ' An open connection is reused only when its database name matches Ubicacion, ignoring
         ' case; otherwise a new one is opened.
         If Conexion IsNot Nothing Then
             If V_EstadoConexion <> ConnectionState.Closed Then
                 If Conexion.Database.ToUpper = Ubicacion.ToUpper Then
-                    AbrirConxion = False
+                    AbrirConexion = False
                 End If
             End If
         End If
 
 
-        If AbrirConxion Then
+        If AbrirConexion Then
             If Not fnc_AbreConexionBBDD(Ubicacion, 1) Then
                 Return False
             End If

@@ -10,7 +10,7 @@ Partial Public Class MantenimientoSQLServer
         Dim Registros As DataSet
         Dim Registrado As DataRow
         Dim Contador As Integer
-        Dim Pongo As Boolean
+        Dim AbrirConexion As Boolean
         Dim Comm As SqlCommand
         Dim SQL As String
 
@@ -21,7 +21,7 @@ Partial Public Class MantenimientoSQLServer
         On Error Resume Next
 
         Contador = 0
-        Pongo = True
+        AbrirConexion = True
 
         Registros = New DataSet
         Comm = New SqlCommand
@@ -31,12 +31,12 @@ Partial Public Class MantenimientoSQLServer
         If Not Conexion Is Nothing Then
             If V_EstadoConexion <> ConnectionState.Closed Then
                 If Conexion.Database.ToUpper = Ubicacion.ToUpper Then
-                    Pongo = False
+                    AbrirConexion = False
                 End If
             End If
         End If
 
-        If Pongo Then
+        If AbrirConexion Then
             If Not fnc_AbreConexionBBDD(Ubicacion, 1) Then
                 Return False
             End If

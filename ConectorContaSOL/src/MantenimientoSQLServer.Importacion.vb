@@ -25,15 +25,15 @@ Partial Public Class MantenimientoSQLServer
             'COMPRUEBO QUE EXISTE ALGUN REGISTRO QUE IMPORTAR
             '---------------------------
             If DatosInsertar.Rows.Count > 0 Then
-                Dim dstDatosDestino As New DataSet, strSQL As String, SDAParadox As SqlDataAdapter
+                Dim dstDatosDestino As New DataSet, strSQL As String, AdaptadorDestino As SqlDataAdapter
                 Dim SBC As SqlBulkCopy, DC As DataColumn
                 '---------------------------
                 'PRIMERO HAGO UNA CONSULTA DE LOS DATOS ACTUALES DE LA BASE DE DATOS (IMPORTANTE NO REFRESCAR DATOS SI REGISTROS ARRASTRADOS FICHEROS)
                 '---------------------------
                 strSQL = "SELECT * FROM " & Tabla & " WHERE 0=NULL;"
-                SDAParadox = New SqlDataAdapter(strSQL, Conexion)
-                SDAParadox.MissingSchemaAction = MissingSchemaAction.AddWithKey
-                SDAParadox.Fill(dstDatosDestino, Tabla)
+                AdaptadorDestino = New SqlDataAdapter(strSQL, Conexion)
+                AdaptadorDestino.MissingSchemaAction = MissingSchemaAction.AddWithKey
+                AdaptadorDestino.Fill(dstDatosDestino, Tabla)
                 '---------------------------
                 'METO LOS DATOS QUE QUIERO IMPORTAR
                 '---------------------------
@@ -64,7 +64,7 @@ Partial Public Class MantenimientoSQLServer
                     SBC.Close()
 
                     dstDatosDestino.Dispose()
-                    SDAParadox.Dispose()
+                    AdaptadorDestino.Dispose()
                 End Try
             End If
             bolRet = True
@@ -96,15 +96,15 @@ Partial Public Class MantenimientoSQLServer
         'MEZCLO DATOS EN LA BBDD
         '---------------------------
         Try
-            Dim dstDatosDestino As New DataSet, dstDatosExistentes As New DataTable, dstDatosFuturos As New DataTable, strSQL As String, SDAParadox As SqlDataAdapter
+            Dim dstDatosDestino As New DataSet, dstDatosExistentes As New DataTable, dstDatosFuturos As New DataTable, strSQL As String, AdaptadorDestino As SqlDataAdapter
             strSQL = "SELECT * FROM " & Tabla & " WHERE 0=NULL;"
-            SDAParadox = New SqlDataAdapter(strSQL, Conexion)
-            SDAParadox.MissingSchemaAction = MissingSchemaAction.AddWithKey
-            SDAParadox.Fill(dstDatosDestino, Tabla)
+            AdaptadorDestino = New SqlDataAdapter(strSQL, Conexion)
+            AdaptadorDestino.MissingSchemaAction = MissingSchemaAction.AddWithKey
+            AdaptadorDestino.Fill(dstDatosDestino, Tabla)
 
             strSQL = "SELECT * FROM " & Tabla
-            SDAParadox = New SqlDataAdapter(strSQL, Conexion)
-            SDAParadox.Fill(dstDatosExistentes)
+            AdaptadorDestino = New SqlDataAdapter(strSQL, Conexion)
+            AdaptadorDestino.Fill(dstDatosExistentes)
 
             If InsertarTextoLblFIC Is Nothing = False Then
                 InsertarTextoLblFIC.Invoke(String.Format("{0} (revisando)", EtiquetaInformativa, DatosInsertar.Rows.Count))
@@ -148,7 +148,7 @@ Partial Public Class MantenimientoSQLServer
 
             dstDatosDestino.Dispose()
             dstDatosFuturos.Dispose()
-            SDAParadox.Dispose()
+            AdaptadorDestino.Dispose()
             dstDatosExistentes.Dispose()
         Catch ex As Exception
             Debug.Print("fnc_MezclarRegistrosNuevos " & ex.ToString)
@@ -182,17 +182,17 @@ Partial Public Class MantenimientoSQLServer
             'COMPRUEBO QUE EXISTE ALGUN REGISTRO QUE IMPORTAR
             '---------------------------
             If DatosInsertar.Rows.Count > 0 Then
-                Dim dstDatosDestino As New DataSet, dstDatosExistentes As New DataTable, strSQL As String, SDAParadox As SqlDataAdapter
+                Dim dstDatosDestino As New DataSet, dstDatosExistentes As New DataTable, strSQL As String, AdaptadorDestino As SqlDataAdapter
                 '---------------------------
                 'PRIMERO BORRO LOS DATOS LA BASE DE DATOS
                 '---------------------------
                 strSQL = "SELECT * FROM " & Tabla & " WHERE 0=NULL;"
-                SDAParadox = New SqlDataAdapter(strSQL, Conexion)
-                SDAParadox.MissingSchemaAction = MissingSchemaAction.AddWithKey
-                SDAParadox.Fill(dstDatosDestino, Tabla)
+                AdaptadorDestino = New SqlDataAdapter(strSQL, Conexion)
+                AdaptadorDestino.MissingSchemaAction = MissingSchemaAction.AddWithKey
+                AdaptadorDestino.Fill(dstDatosDestino, Tabla)
                 strSQL = "SELECT * FROM " & Tabla
-                SDAParadox = New SqlDataAdapter(strSQL, Conexion)
-                SDAParadox.Fill(dstDatosExistentes)
+                AdaptadorDestino = New SqlDataAdapter(strSQL, Conexion)
+                AdaptadorDestino.Fill(dstDatosExistentes)
                 If InsertarTextoLblFIC Is Nothing = False Then
                     InsertarTextoLblFIC.Invoke(String.Format("{0} (revisando)", EtiquetaInformativa, DatosInsertar.Rows.Count))
                 End If
@@ -238,7 +238,7 @@ Partial Public Class MantenimientoSQLServer
 
                 dstDatosDestino.Dispose()
                 dstDatosDestinoSinFiltroRepetidos.Dispose()
-                SDAParadox.Dispose()
+                AdaptadorDestino.Dispose()
                 dstDatosExistentes.Dispose()
             End If
 

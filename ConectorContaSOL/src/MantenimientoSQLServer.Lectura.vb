@@ -201,7 +201,7 @@ Partial Public Class MantenimientoSQLServer
 
         ' The null-control groups are built from the query text before execution. They are
         ' completed from the row only after Read.
-        prc_InicilizaControlNulos1((Seleccion), ValorCampoCte, ColNulos)
+        prc_InicializaControlNulos1((Seleccion), ValorCampoCte, ColNulos)
 
         If V_ActivarLOG Then Debug.Print("LeerRegSelFicha " & Seleccion)
 
@@ -214,7 +214,7 @@ Partial Public Class MantenimientoSQLServer
                 If .HasRows Then
                     .Read()
 
-                    prc_InicilizaControlNulos2(ValorCampoCte, ColNulos, Registro)
+                    prc_InicializaControlNulos2(ValorCampoCte, ColNulos, Registro)
 
                     For Ind As Integer = 0 To .FieldCount - 1
                         ValorCampoTabla = Registro.GetName(Ind)

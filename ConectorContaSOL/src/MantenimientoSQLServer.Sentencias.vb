@@ -21,13 +21,13 @@ Partial Public Class MantenimientoSQLServer
         Dim NombreTabla As String = ""
         Dim daTabla As New SqlDataAdapter
         Dim dsTabla As New DataSet
-        Dim AbiertaAntes As Boolean = True
+        Dim AbrioConexion As Boolean = True
         Static ReintentoBorrado As Boolean
 
         'Si hay alguna conexión abierta y es la misma de la que se desea comprobar su tabla no la abro y cierro 
         If Conexion IsNot Nothing AndAlso V_EstadoConexion <> ConnectionState.Closed AndAlso
             Conexion.Database.ToUpper = Ubicacion.ToUpper() Then
-            AbiertaAntes = False
+            AbrioConexion = False
         Else
             If fnc_AbreConexionBBDD(Ubicacion, 1) = False Then Return False
         End If
@@ -136,7 +136,7 @@ Partial Public Class MantenimientoSQLServer
 
         Try
             'Si no se utiliza BulkCopy para escribir los registros la carga de los datos tarda mucho en la primera carga. 
-            Dim Selupd As Boolean = (SelUpdate <> ""), IsUpdateResgistro As Boolean = False
+            Dim Selupd As Boolean = (SelUpdate <> ""), IsUpdateRegistro As Boolean = False
             Dim daTabla As New SqlDataAdapter
             Dim daCommandBuilder As SqlCommandBuilder
             Dim dsTabla As New DataSet
@@ -174,7 +174,7 @@ Partial Public Class MantenimientoSQLServer
                 Dim Reg As Collection = CType(Registros.Item(i), Collection)
                 Dim drNew As DataRow
 
-                IsUpdateResgistro = False
+                IsUpdateRegistro = False
 
                 If Selupd Then
                     auxStr = ""
@@ -208,7 +208,7 @@ Partial Public Class MantenimientoSQLServer
                         If Selupd Then daTabla.UpdateCommand.Parameters.Add("@" & columnOperar.ColumnName, tpDatCol, 0, columnOperar.ColumnName)
                     End If
                 Next
-                If Not IsUpdateResgistro Then dsTabla.Tables(0).Rows.Add(drNew)
+                If Not IsUpdateRegistro Then dsTabla.Tables(0).Rows.Add(drNew)
                 If barAUX IsNot Nothing Then barAUX.Value += 1
                 If Not IsNothing(EtiquetaInformativa) Then
                     RegistroActual += 1
@@ -218,13 +218,13 @@ Partial Public Class MantenimientoSQLServer
             Dim tabTrabajo As New DataTable
             tabTrabajo = dsTabla.Tables(0).Copy
             tabTrabajo.TableName = Tabla
-            Dim sBKCCursos As SqlBulkCopy = New SqlBulkCopy(Conexion, SqlBulkCopyOptions.Default, If(EnTransaccion, ActualTransaccion, Nothing))
-            sBKCCursos.DestinationTableName = Tabla
-            sBKCCursos.BulkCopyTimeout = 0
+            Dim CopiaMasiva As SqlBulkCopy = New SqlBulkCopy(Conexion, SqlBulkCopyOptions.Default, If(EnTransaccion, ActualTransaccion, Nothing))
+            CopiaMasiva.DestinationTableName = Tabla
+            CopiaMasiva.BulkCopyTimeout = 0
             For Each columnTrabajo As DataColumn In dsTabla.Tables(0).Columns
-                sBKCCursos.ColumnMappings.Add(columnTrabajo.ColumnName, columnTrabajo.ColumnName)
+                CopiaMasiva.ColumnMappings.Add(columnTrabajo.ColumnName, columnTrabajo.ColumnName)
             Next
-            sBKCCursos.WriteToServer(tabTrabajo)
+            CopiaMasiva.WriteToServer(tabTrabajo)
             tabTrabajo.Dispose()
 
 
@@ -329,12 +329,12 @@ Partial Public Class MantenimientoSQLServer
         MantenerConexion = True
 
         Dim TBD As New SqlCommand
-        Dim AbiertaAntes As Boolean = True
+        Dim AbrioConexion As Boolean = True
         Static ReintentoEjecuta As Boolean
         'Si hay alguna conexión abierta y es la misma de la que se desea comprobar su tabla no la abro y cierro 
         If Conexion IsNot Nothing AndAlso V_EstadoConexion <> ConnectionState.Closed AndAlso
             Conexion.Database.ToUpper = Ubicacion.ToUpper() Then
-            AbiertaAntes = False
+            AbrioConexion = False
         Else
             If fnc_AbreConexionBBDD(Ubicacion, 1) = False Then Return False
         End If

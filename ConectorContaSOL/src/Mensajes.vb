@@ -19,13 +19,13 @@ Public Class Mensajes
         End If
 
 
-        Dim Fporta As Form = Nothing
+        Dim FormMenu As Form = Nothing
         If Rutinas.Cargado(Rutinas.eFormCargado.Suite_Form_Menu) Then
-            Fporta = My.Application.OpenForms("Form_Menu")
+            FormMenu = My.Application.OpenForms("Form_Menu")
         End If
 
 
-        Dim Fac As Form = Rutinas.fnc_ActiveForm()
+        Dim FormActivo As Form = Rutinas.fnc_ActiveForm()
 
         ' While the suite suspension menu is loaded, this returns 0 before anything else: no title
         ' lookup, no beep, no box.

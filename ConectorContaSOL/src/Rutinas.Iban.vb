@@ -401,10 +401,10 @@ fError:
     ' FUNCION PARA CONTROLAR SI EL CODIGO DE UNA EMPRESA QUE VAMOS A UTILIZAR
     ' SOLO TIENE LETRAS Y NÚMEROS
     Public Function fnc_ComprobarCodEmpresa(ByVal CodEmp As String, ByRef MensajeError As String) As Boolean
-        Dim I As Byte, VeryLarge As Byte
+        Dim I As Byte, Longitud As Byte
         CodEmp = UCase(CodEmp)
-        VeryLarge = Len(CodEmp)
-        For I = 1 To VeryLarge
+        Longitud = Len(CodEmp)
+        For I = 1 To Longitud
             ' Accepted characters are 0-9, A-Z and underscore. Ñ and accented letters are
             ' rejected. An empty code returns True, and MensajeError is set only on failure.
             If (Mid(CodEmp, I, 1) < "0" Or Mid(CodEmp, I, 1) > "9") And (Mid(CodEmp, I, 1) < "A" Or Mid(CodEmp, I, 1) > "Z") And Mid(CodEmp, I, 1) <> "_" Then

@@ -93,7 +93,7 @@ MsgCargaOpenOffice:
     Public Sub prc_UtilidadesCalc()
         Dim objServiceManager As Object
         Dim objDesktop As Object
-        Dim objCafic As Object
+        Dim objCalc As Object
 
         On Error Resume Next
         Err.Clear()
@@ -105,14 +105,14 @@ MsgCargaOpenOffice:
         End If
         objDesktop = objServiceManager.createInstance("com.sun.star.frame.Desktop")
         ' Same call as for Writer, but "private:factory/scalc" opens a new empty Calc spreadsheet.
-        objCafic = objDesktop.loadComponentFromURL("private:factory/scalc", "_blank", 0, New Object() {})
+        objCalc = objDesktop.loadComponentFromURL("private:factory/scalc", "_blank", 0, New Object() {})
         Application.DoEvents()
         Threading.Thread.Sleep(1000)
         Application.DoEvents()
 
         objServiceManager = Nothing
         objDesktop = Nothing
-        objCafic = Nothing
+        objCalc = Nothing
     End Sub
 
 #End Region

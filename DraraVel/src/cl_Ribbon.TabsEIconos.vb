@@ -265,14 +265,14 @@ Partial Public Class cl_Ribbon
             If ArchivoZip.Entries.Contains(Icono) = False Then
                 Dim bmpVacio As New Bitmap(16, 16)
                 Dim hIcon As IntPtr = bmpVacio.GetHicon()
-                Dim ioi As Icon
+                Dim IconoVacio As Icon
                 Using icoTmp As Icon = Icon.FromHandle(hIcon)
-                    ioi = CType(icoTmp.Clone(), Icon)
+                    IconoVacio = CType(icoTmp.Clone(), Icon)
                 End Using
                 prc_DestruyeIcono(hIcon)
                 bmpVacio.Dispose()
                 TimIconosSuma += TimIconos.ElapsedTicks
-                Return ioi
+                Return IconoVacio
             End If
 
             '-------------------------NUEVO------------------------------

@@ -11,7 +11,7 @@ Partial Class cmbCOM
             If m_Label IsNot Nothing Then m_Label.Dispose()
             mItemsCombo = Nothing
             If timFOC.Enabled Then timFOC.Enabled = False
-            RemoveHandler timFOC.Tick, AddressOf Me.timFOCO
+            RemoveHandler timFOC.Tick, AddressOf Me.timFOC_Tick
             MyBase.Dispose(disposing)
         End Try
     End Sub

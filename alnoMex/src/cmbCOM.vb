@@ -100,7 +100,7 @@ Public Class cmbCOM
 
         timFOC = New Timer
         timFOC.Interval = 200
-        AddHandler timFOC.Tick, AddressOf Me.timFOCO
+        AddHandler timFOC.Tick, AddressOf Me.timFOC_Tick
 
         timCAR = New Timer
 
@@ -816,7 +816,7 @@ Public Class cmbCOM
         End If
     End Sub
 
-    Private Sub timFOCO(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub timFOC_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Try
             If (mItemsCombo IsNot Nothing) Then
                 ' Closes only when neither the combo nor the pop-up holds focus. The timer is

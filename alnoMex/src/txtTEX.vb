@@ -309,7 +309,7 @@ Partial Public Class txtTEX
             If Len(VSeg) = 11 Then
                 ' The check runs only when the text reads back as the same number after symbols
                 ' are stripped and Val parses it. Text with letters raises no error here.
-                If Trim(Val(fnc_FormateaXML(MyBase.Text))).PadLeft(Len(VSeg), "0") = VSeg Then
+                If Trim(Val(fnc_QuitaSimbolos(MyBase.Text))).PadLeft(Len(VSeg), "0") = VSeg Then
                     If fnc_ValidaNumSegSocial(VSeg, True) = False Then
                         If m_Label Is Nothing = False Then
                             m_Label.ForeColor = System.Drawing.Color.Red
@@ -328,7 +328,7 @@ Partial Public Class txtTEX
             End If
             Dim VSeg = Replace(MyBase.Text, "/", "")
             If Len(VSeg) = 12 Then
-                If Trim(Val(fnc_FormateaXML(MyBase.Text))).PadLeft(Len(VSeg), "0") = VSeg Then
+                If Trim(Val(fnc_QuitaSimbolos(MyBase.Text))).PadLeft(Len(VSeg), "0") = VSeg Then
                     If fnc_ValidaNumSegSocial(VSeg, False) = False Then
                         If m_Label Is Nothing = False Then
                             m_Label.ForeColor = System.Drawing.Color.Red
@@ -339,7 +339,7 @@ Partial Public Class txtTEX
             Else
                 ' Any other length that still reads as the same number is reported as wrong. Empty
                 ' text is not, because Val of it reads "0".
-                If Trim(Val(fnc_FormateaXML(MyBase.Text))).PadLeft(Len(VSeg), "0") = VSeg Then
+                If Trim(Val(fnc_QuitaSimbolos(MyBase.Text))).PadLeft(Len(VSeg), "0") = VSeg Then
                     If m_Label Is Nothing = False Then
                         m_Label.ForeColor = System.Drawing.Color.Red
                     End If
@@ -886,7 +886,7 @@ sino:
     End Function
 
     <System.Diagnostics.DebuggerNonUserCode()> _
-    Private Function fnc_FormateaXML(ByVal Texto As String) As String
+    Private Function fnc_QuitaSimbolos(ByVal Texto As String) As String
         Dim SimbolosOrigen, SimbolosDeSustitucion As String, I As Integer, SimbolosAEliminar As String
 
         ' The two lists are matched by position, so both must keep the same length (50 characters)
@@ -910,7 +910,7 @@ sino:
                 Texto = Replace(Texto, Mid(SimbolosAEliminar, I, 1), "")
             Next
         End If
-        fnc_FormateaXML = Trim(Texto)
+        fnc_QuitaSimbolos = Trim(Texto)
     End Function
 
 #End Region

@@ -411,15 +411,13 @@ Partial Public Class cl_Ribbon
         End If
 
         Try
-            Dim Mi_OpMenu2 As OpcionesMenu = (From opMenu In ListaID Where opMenu.Tipo <> OpcionesMenu.TipoControl.tNinguno And opMenu.Nombre = Obj.Tag Take 1)(0)
-
             ' Both branches raise the same Ribbon_Click, so listeners receive the same call either
             ' way.
-            Select Case Mi_OpMenu2.ID
+            Select Case Mi_OpMenu.ID
                 Case Is < 10000
-                    prc_OpcionSuite(Mi_OpMenu2)
+                    prc_OpcionSuite(Mi_OpMenu)
                 Case Else
-                    prc_OpcionPulsada(Mi_OpMenu2)
+                    prc_OpcionPulsada(Mi_OpMenu)
             End Select
         Catch ex As Exception
         End Try

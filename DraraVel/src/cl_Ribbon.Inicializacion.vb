@@ -366,14 +366,14 @@ Partial Public Class cl_Ribbon
         ' BrochaApp and BrochaForm are shared, so a new brush here changes what every instance
         ' paints with. An existing brush is recoloured in place so repeated calls do not pile up
         ' GDI handles.
-        If TypeOf BrochaApp Is SolidBrush Then
-            DirectCast(BrochaApp, SolidBrush).Color = ColorFuerte
+        If BrochaApp IsNot Nothing Then
+            BrochaApp.Color = ColorFuerte
         Else
             BrochaApp = New SolidBrush(ColorFuerte)
         End If
 
-        If TypeOf BrochaForm Is SolidBrush Then
-            DirectCast(BrochaForm, SolidBrush).Color = ColorFondoForm
+        If BrochaForm IsNot Nothing Then
+            BrochaForm.Color = ColorFondoForm
         Else
             BrochaForm = New SolidBrush(ColorFondoForm)
         End If

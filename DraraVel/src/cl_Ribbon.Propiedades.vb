@@ -462,9 +462,9 @@ Partial Public Class cl_Ribbon
 					' The option is looked up by name first, so a name not in ListaID does
 					' nothing.
 					If (From id In ListaID Where id.Nombre = Nombre).Count > 0 Then
-						' The property is set late-bound through Object, so this line compiles
-						' only with Option Strict Off. A failure is ignored.
-						CType(MiOpcion(Nombre).Objeto, Object).visible = value
+						' The property is set late-bound, so this line compiles only with
+						' Option Strict Off. A failure is ignored.
+						MiOpcion(Nombre).Objeto.visible = value
 					End If
 				Catch ex As Exception
 					' SI HA DADO ERROR PASO AL SIGUIENTE

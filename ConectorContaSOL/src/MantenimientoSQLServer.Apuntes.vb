@@ -552,12 +552,7 @@ Err_Rtn:
         Catch ex As System.InvalidOperationException When Not Reintentando
             ' The retry receives Campos already extended with the keys, which the duplicate check
             ' absorbs.
-            Reintentando = True
-            Try
-                fnc_PropiedadesCampos = fnc_PropiedadesCampos(Tabla, Ubicacion, Campos)
-            Finally
-                Reintentando = False
-            End Try
+            fnc_PropiedadesCampos = fnc_Reintento(Reintentando, Function() fnc_PropiedadesCampos(Tabla, Ubicacion, Campos))
             Exit Function
         Catch ex As Exception
             'error
@@ -639,12 +634,7 @@ Err_Rtn:
             Reader.Dispose()
 
         Catch ex As System.InvalidOperationException When Not Reintentando
-            Reintentando = True
-            Try
-                fnc_ObtenerClaves = fnc_ObtenerClaves(Tabla, Ubicacion)
-            Finally
-                Reintentando = False
-            End Try
+            fnc_ObtenerClaves = fnc_Reintento(Reintentando, Function() fnc_ObtenerClaves(Tabla, Ubicacion))
             Exit Function
         Catch ex As Exception
             fnc_ObtenerClaves = New String() {}
@@ -688,12 +678,7 @@ Err_Rtn:
             fnc_CargarDatos = Resultado
 
         Catch ex As System.InvalidOperationException When Not Reintentando
-            Reintentando = True
-            Try
-                fnc_CargarDatos = fnc_CargarDatos(SentenciaSql, Ubicacion)
-            Finally
-                Reintentando = False
-            End Try
+            fnc_CargarDatos = fnc_Reintento(Reintentando, Function() fnc_CargarDatos(SentenciaSql, Ubicacion))
             Exit Function
         Catch ex As Exception
             fnc_CargarDatos = Resultado

@@ -458,12 +458,7 @@ Partial Public Class MantenimientoSQLServer
             If ReintentandoLectura Then
                 wRegistro = New Collection
             Else
-                ReintentandoLectura = True
-                Try
-                    wRegistro = LeerRegistroNuevo(Tabla, Ubicacion, Campos)
-                Finally
-                    ReintentandoLectura = False
-                End Try
+                wRegistro = fnc_Reintento(ReintentandoLectura, Function() LeerRegistroNuevo(Tabla, Ubicacion, Campos))
             End If
 
         Catch ex As Exception

@@ -324,12 +324,7 @@ Partial Public Class MantenimientoSQLServer
         Catch ex As InvalidOperationException When Not ReintentandoSobreescritura
             ' This repeats the whole call once with the same arguments. This call's Finally runs after
             ' the repeated call returns.
-            ReintentandoSobreescritura = True
-            Try
-                Return EscribirRegistrosNuevosSobreescribiendo(Tabla, Registros, Ubicacion, barAUX, EtiquetaInformativa, InsertarTextoLblFIC, Campos)
-            Finally
-                ReintentandoSobreescritura = False
-            End Try
+            Return fnc_Reintento(ReintentandoSobreescritura, Function() EscribirRegistrosNuevosSobreescribiendo(Tabla, Registros, Ubicacion, barAUX, EtiquetaInformativa, InsertarTextoLblFIC, Campos))
         Catch ex As Exception
             If File.Exists(appPath(False) & "\Programando.ini") Then msgTexto("Error al grabar:" & vbCrLf & vbCrLf & ex.Message, MsgBoxStyle.OkOnly, "", False, "", False, Nothing, False, False, Nothing, False, False, Nothing, False, False, Nothing, False)
             Return False

@@ -275,12 +275,7 @@ Partial Public Class MantenimientoSQLServer
             ' a second one returns an empty collection. The nested call opens and closes its own
             ' connection, and then this call's Finally still runs.
             If Registro IsNot Nothing AndAlso Not Registro.IsClosed Then Registro.Close()
-            ReintentandoLeerRegSelFicha = True
-            Try
-                LeerRegSelFicha = LeerRegSelFicha(Seleccion, Ubicacion)
-            Finally
-                ReintentandoLeerRegSelFicha = False
-            End Try
+            LeerRegSelFicha = fnc_Reintento(ReintentandoLeerRegSelFicha, Function() LeerRegSelFicha(Seleccion, Ubicacion))
         Catch ex As Exception
             If Registro IsNot Nothing AndAlso Not Registro.IsClosed Then Registro.Close()
             LeerRegSelFicha = New Collection

@@ -60,12 +60,7 @@ Partial Public Class MantenimientoSQLServer
             'ERROR: No se pudieron actualizar todos o parte de los registros, o se estaba utilizando una función de fila en lugar de una función de tabla. 
             'Comunique el problema al soporte técnico con toda la información que tenga sobre la situación.
             If ReintentoBorrado Then Return False
-            ReintentoBorrado = True
-            Try
-                Return BorrarRegSel(Seleccion, Ubicacion)
-            Finally
-                ReintentoBorrado = False
-            End Try
+            Return fnc_Reintento(ReintentoBorrado, Function() BorrarRegSel(Seleccion, Ubicacion))
         Catch ex As Exception
             Return False
         Finally
@@ -365,12 +360,7 @@ Partial Public Class MantenimientoSQLServer
             'ERROR: No se pudieron actualizar todos o parte de los registros, o se estaba utilizando una función de fila en lugar de una función de tabla. 
             'Comunique el problema al soporte técnico con toda la información que tenga sobre la situación.
             If Not ReintentoEjecuta Then
-                ReintentoEjecuta = True
-                Try
-                    Ejecuta = Ejecuta(Seleccion, Ubicacion)
-                Finally
-                    ReintentoEjecuta = False
-                End Try
+                Ejecuta = fnc_Reintento(ReintentoEjecuta, Function() Ejecuta(Seleccion, Ubicacion))
             End If
         Catch ex As Exception
 

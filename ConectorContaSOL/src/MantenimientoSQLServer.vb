@@ -211,6 +211,19 @@ Partial Public Class MantenimientoSQLServer
         End Select
     End Function
 
+    ''' <summary>
+    ''' Repeats a failed call once: Reintentando stays True while Llamada runs, so the method's
+    ''' own guard lets a second failure through to its other error handling.
+    ''' </summary>
+    Private Shared Function fnc_Reintento(Of T)(ByRef Reintentando As Boolean, ByVal Llamada As Func(Of T)) As T
+        Reintentando = True
+        Try
+            Return Llamada()
+        Finally
+            Reintentando = False
+        End Try
+    End Function
+
 #Region "config"
 
     ' Lo uso en varios repositorios. Imparcial.
@@ -304,12 +317,7 @@ Partial Public Class MantenimientoSQLServer
             RS.Dispose()
         Catch ex As InvalidOperationException When Not Reintentando
             '////No hay resultados que leer. error del porveedor es que un reader no puede ejecutar el close si no ha terminado
-            Reintentando = True
-            Try
-                Return prc_LeerConfiguraciones(Campos, Campos2, Campos3, Campos4, Campos5, Campos6, Ubicacion)
-            Finally
-                Reintentando = False
-            End Try
+            Return fnc_Reintento(Reintentando, Function() prc_LeerConfiguraciones(Campos, Campos2, Campos3, Campos4, Campos5, Campos6, Ubicacion))
         Catch ex As Exception
             If RS IsNot Nothing AndAlso Not RS.IsClosed Then RS.Close()
             TR = New Collection()
@@ -351,12 +359,7 @@ Partial Public Class MantenimientoSQLServer
             )
         Catch ex As InvalidOperationException When Not Reintentando
             '////No hay resultados que leer. error del porveedor es que un reader no puede ejecutar el close si no ha terminado
-            Reintentando = True
-            Try
-                Return prc_GrabarConfiguraciones(Tabla, Ubicacion)
-            Finally
-                Reintentando = False
-            End Try
+            Return fnc_Reintento(Reintentando, Function() prc_GrabarConfiguraciones(Tabla, Ubicacion))
         Catch ex As Exception
             ' Any error other than a first InvalidOperationException is reported as False.
             Return False
@@ -455,12 +458,7 @@ Partial Public Class MantenimientoSQLServer
         Catch ex As InvalidOperationException When Not Reintentando
             '////No hay resultados que leer. error del porveedor es que un reader no puede ejecutar el close si no ha terminado
             Debug.Print("CargaTabla -> " & ex.Message)
-            Reintentando = True
-            Try
-                Return CargaTabla(Seleccion, Ubicacion, IndiceTabla, DevolverNulos)
-            Finally
-                Reintentando = False
-            End Try
+            Return fnc_Reintento(Reintentando, Function() CargaTabla(Seleccion, Ubicacion, IndiceTabla, DevolverNulos))
         Catch ex As SqlException
             Debug.Print("CargaTabla -> " & ex.Message)
             Return New Collection
@@ -531,12 +529,7 @@ Partial Public Class MantenimientoSQLServer
 
         Catch ex As InvalidOperationException When Not Reintentando
             '////No hay resultados que leer. error del porveedor es que un reader no puede ejecutar el close si no ha terminado
-            Reintentando = True
-            Try
-                Return CargaTablaMI1(Seleccion, Ubicacion, IndiceTabla)
-            Finally
-                Reintentando = False
-            End Try
+            Return fnc_Reintento(Reintentando, Function() CargaTablaMI1(Seleccion, Ubicacion, IndiceTabla))
         Catch ex As SqlException
             Return New Collection
         Catch ex As Exception

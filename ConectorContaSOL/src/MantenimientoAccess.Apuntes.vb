@@ -554,8 +554,6 @@ PeASac:
             Do While Registro.Read
                 ExisteCodigo = True
             Loop
-            Registro.Close()
-            Registro.Dispose()
         Catch ex As Exception
             Dim FinBucle As Boolean = True
 
@@ -565,7 +563,7 @@ PeASac:
             ' too.
             Exit Function
         Finally
-            If Registro IsNot Nothing AndAlso Not Registro.IsClosed Then Registro.Close()
+            If Registro IsNot Nothing Then Registro.Close()
             cmOrdenSQL.Dispose()
             fnc_CierraConexion(False)
             MantenerConexion = False

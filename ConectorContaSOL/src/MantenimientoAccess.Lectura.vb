@@ -114,10 +114,6 @@ Partial Public Class MantenimientoAccess
 
             End If
 
-            ORegistro.Dispose()
-            dr.Close()
-            dr.Dispose()
-
         Catch ex As Exception
             Dim Fallo As Boolean = True
 
@@ -138,7 +134,7 @@ Partial Public Class MantenimientoAccess
 
         Finally
 
-            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             If ORegistro IsNot Nothing Then ORegistro.Dispose()
 
             'si le llaman desde otra rutina, no cierra la conexión
@@ -505,9 +501,6 @@ Partial Public Class MantenimientoAccess
 
             End If
 
-            dr.Close()
-            dr.Dispose()
-
         Catch ex As Exception
             Dim Fallo As Boolean = True
 
@@ -517,7 +510,7 @@ Partial Public Class MantenimientoAccess
 
         Finally
 
-            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ORegistro.Dispose()
 
             'si le llaman desde otra rutina, no cierra la conexión
@@ -699,9 +692,6 @@ Partial Public Class MantenimientoAccess
 
             End If
 
-            dr.Close()
-            dr.Dispose()
-
         Catch ex As Exception
             Dim Fallo As Boolean = True
 
@@ -710,7 +700,7 @@ Partial Public Class MantenimientoAccess
 
         Finally
 
-            If dr IsNot Nothing AndAlso Not dr.IsClosed Then dr.Close()
+            If dr IsNot Nothing Then dr.Close()
             ORegistro.Dispose()
 
             'si le llaman desde otra rutina, no cierra la conexión

@@ -292,9 +292,6 @@ Public Class MantenimientoAccessMDB
 
         Loop
       End If
-      Command.Dispose()
-      Leer.Close()
-      Leer.Dispose()
       GC.Collect()
     Catch ex As InvalidOperationException When Not ReintentandoCarga
       ' Retries the whole call once, reopening if needed, and returns that result.

@@ -49,10 +49,7 @@ Public Class Clase_BotonRibbon
 
         End Get
         Set(value As String)
-            Dim sSufijo As String = " (" & MiOpcion.ID & ")"
-            If cl_Ribbon.MostrarID = True AndAlso value IsNot Nothing AndAlso value.EndsWith(sSufijo) Then
-                value = value.Substring(0, value.Length - sSufijo.Length)
-            End If
+            value = cl_Ribbon.fnc_SinSufijoID(value, MiOpcion.ID)
             If TypeOf (MiOpcion.Objeto) Is RibbonMenu Then
                 ' With cl_Ribbon.MostrarID true, value "Ventas" for ID 12 is stored as "Ventas
                 ' (12)".

@@ -157,12 +157,21 @@ Partial Public Class cl_Ribbon : Implements IDisposable
     ''' Sets the caption of the contextual tab whose Name or ID is "s" followed by ID; for example,
     ''' ID 42 matches "s42". Only the first match is changed.
     ''' </summary>
+    ''' <summary>
+    ''' Texto without the " (ID)" suffix that MostrarID adds to captions, so a caption read back and
+    ''' written again gets the suffix only once.
+    ''' </summary>
+    Friend Shared Function fnc_SinSufijoID(ByVal Texto As String, ByVal ID As Integer) As String
+        Dim Sufijo As String = " (" & ID & ")"
+        If MostrarID AndAlso Texto IsNot Nothing AndAlso Texto.EndsWith(Sufijo) Then Return Texto.Substring(0, Texto.Length - Sufijo.Length)
+        Return Texto
+    End Function
+
     Public Sub prc_PonerTextoTabContext(ByVal ID As Integer, ByVal Texto As String)
         Dim MiTab As C1.Win.C1Ribbon.RibbonContextualTabGroup
         ' ID 0 is never looked up and leaves every caption unchanged.
         If ID = 0 Then Exit Sub
-        ' A caption read back with its " (ID)" suffix gets the suffix only once.
-        If MostrarID AndAlso Texto.EndsWith(" (" & ID.ToString & ")") Then Texto = Texto.Substring(0, Texto.Length - (" (" & ID.ToString & ")").Length)
+        Texto = fnc_SinSufijoID(Texto, ID)
         For K As Integer = 0 To MiRibbon.ContextualTabGroups.Count - 1
             MiTab = MiRibbon.ContextualTabGroups(K)
             For Each FilaTab In MiTab.Tabs

@@ -264,12 +264,7 @@ Partial Public Class cl_Ribbon
             End If
             If ArchivoZip.Entries.Contains(Icono) = False Then
                 Dim bmpVacio As New Bitmap(16, 16)
-                Dim hIcon As IntPtr = bmpVacio.GetHicon()
-                Dim IconoVacio As Icon
-                Using icoTmp As Icon = Icon.FromHandle(hIcon)
-                    IconoVacio = CType(icoTmp.Clone(), Icon)
-                End Using
-                prc_DestruyeIcono(hIcon)
+                Dim IconoVacio As Icon = fnc_IconoDeBitmap(bmpVacio)
                 bmpVacio.Dispose()
                 TimIconosSuma += TimIconos.ElapsedTicks
                 Return IconoVacio
@@ -302,11 +297,7 @@ Partial Public Class cl_Ribbon
                 End If
             Else
                 Dim MiBitmap As New Bitmap(mstr)
-                Dim hIco As IntPtr = MiBitmap.GetHicon
-                Using icoTmp As Icon = Icon.FromHandle(hIco)
-                    ic = CType(icoTmp.Clone(), Icon)
-                End Using
-                prc_DestruyeIcono(hIco)
+                ic = fnc_IconoDeBitmap(MiBitmap)
                 MiBitmap.Dispose()
             End If
             mstr.Close()
@@ -323,6 +314,16 @@ Partial Public Class cl_Ribbon
     End Function
     <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="DestroyIcon")>
     Private Shared Function fnc_DestroyIcon(hIcon As IntPtr) As Boolean
+    End Function
+    ''' <summary>
+    ''' An icon of the bitmap that owns its own handle, so the one GetHicon made can be freed.
+    ''' </summary>
+    Private Shared Function fnc_IconoDeBitmap(Imagen As Bitmap) As Icon
+        Dim hIcon As IntPtr = Imagen.GetHicon()
+        Using Temporal As Icon = Icon.FromHandle(hIcon)
+            fnc_IconoDeBitmap = CType(Temporal.Clone(), Icon)
+        End Using
+        prc_DestruyeIcono(hIcon)
     End Function
     Private Shared Sub prc_DestruyeIcono(hIcon As IntPtr)
         ' Mono has no user32, so there the handle is left to the runtime.

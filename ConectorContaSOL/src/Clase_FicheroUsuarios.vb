@@ -160,10 +160,7 @@ Public Class Clase_FichaUsuario2
 
             On Error GoTo 0
             If Not cImagen Is Nothing Then
-                Using MSImagen As New System.IO.MemoryStream
-                    cImagen.Save(MSImagen, System.Drawing.Imaging.ImageFormat.Png)
-                    .Add(MSImagen.ToArray(), "IMAUSU")
-                End Using
+                .Add(fnc_ImagenPNG(cImagen), "IMAUSU")
             End If
             .Add(cAccGES, "GESUSU")
             .Add(cAccCON, "CONUSU")

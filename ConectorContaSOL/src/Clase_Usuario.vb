@@ -227,10 +227,7 @@ Public Class Clase_Usuario
             Col.Add(cATAUSU, "ATAUSU")
             Col.Add(cBCFUSU, "BCFUSU")
             If Not cImagen Is Nothing Then
-                Using MSImagen As New System.IO.MemoryStream
-                    cImagen.Save(MSImagen, System.Drawing.Imaging.ImageFormat.Png)
-                    Col.Add(MSImagen.ToArray(), "IMAUSU")
-                End Using
+                Col.Add(fnc_ImagenPNG(cImagen), "IMAUSU")
             Else
                 ' New Byte(0) {} is a one-byte array, the marker the reader turns back into
                 ' Nothing.

@@ -69,6 +69,14 @@ Partial Public Module Rutinas
         'ItemKey de una Collection por un índice
         fnc_ItemKey = fnc_ObtenerKeyColeccion(Coleccion, Indice)
     End Function
+
+    ''' <summary>The image as PNG bytes, as a user's picture is stored in IMAUSU.</summary>
+    Public Function fnc_ImagenPNG(ByVal Imagen As Image) As Byte()
+        Using Bytes As New System.IO.MemoryStream
+            Imagen.Save(Bytes, System.Drawing.Imaging.ImageFormat.Png)
+            Return Bytes.ToArray()
+        End Using
+    End Function
 #End Region
 #Region "Carpeta base"
 

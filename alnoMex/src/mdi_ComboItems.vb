@@ -327,8 +327,9 @@ Public Class ComboItems
 
 
     Private Sub prc_DibujarLabel(ByVal sender As Object, ByVal e As PaintEventArgs)
-        e.Graphics.DrawLine(PenBorde, New Point(CInt(2 * vFactorPantalla.Width), CInt(DirectCast(sender, Control).ClientRectangle.Height - (1 * vFactorPantalla.Height))), _
-                                      New Point(CInt(DirectCast(sender, Control).ClientRectangle.Width - (2 * vFactorPantalla.Width)), CInt(DirectCast(sender, Control).ClientRectangle.Height - (1 * vFactorPantalla.Height))))
+        Dim Area As Rectangle = DirectCast(sender, Control).ClientRectangle
+        e.Graphics.DrawLine(PenBorde, New Point(CInt(2 * vFactorPantalla.Width), CInt(Area.Height - (1 * vFactorPantalla.Height))), _
+                                      New Point(CInt(Area.Width - (2 * vFactorPantalla.Width)), CInt(Area.Height - (1 * vFactorPantalla.Height))))
 
         If MiCombo.EsBusquedaMenu And Visible Then
 

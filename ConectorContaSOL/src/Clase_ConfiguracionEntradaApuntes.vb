@@ -400,12 +400,73 @@ Public Class Clase_ConfiguracionEntradaApuntes
         'GestionDocumental
         prc_GrabarGestionDocumental()
 
+        ' The settings go under the keys prc_LeerDatos reads.
+        'IntroduccionAsientos
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiDiarioHabitual", cIntrAsiDiarioHabitual)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiNumAsiAuto", cIntrAsiNumAsiAuto)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiNumAsiAutoCorrelativos", cIntrAsiNumAsiAutoCorrelativos)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiUsarConceptosCliPro", cIntrAsiUsarConceptosCliPro)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiUsarNumeroDocumento", cIntrAsiUsarNumeroDocumento)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiUsarValoresContramoneda", cIntrAsiUsarValoresContramoneda)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiUsarDepartamentos", cIntrAsiUsarDepartamentos)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiRegIVASegunNaturaleza", cIntrAsiRegIVASegunNaturaleza)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiAutomatizarRegAutoFactura", cIntrAsiAutomatizarRegAutoFactura)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiActivarAlInicio", cIntrAsiActivarAlInicio)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiAvisarAsientosDescuadrados", cIntrAsiAvisarAsientosDescuadrados)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiMostrarSaldosTodosDiarios", cIntrAsiMostrarSaldosTodosDiarios)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiRepetirConcepto", cIntrAsiRepetirConcepto)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesIntrAsiRepetirDocumento", cIntrAsiRepetirDocumento)
+        'DatosAuxiliares
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesDatAuxVerEstadoPunteo", cDatAuxVerEstadoPunteo)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesDatAuxVerTipoIVAEnlazado", cDatAuxVerTipoIVAEnlazado)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesDatAuxVerRegistroIVAEnlazado", cDatAuxVerRegistroIVAEnlazado)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesDatAuxVerDepartamentoAsignado", cDatAuxVerDepartamentoAsignado)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesDatAuxVerSubdepartamentoAsignado", cDatAuxVerSubdepartamentoAsignado)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesDatAuxVerUsuariosFechaCreacion", cDatAuxVerUsuariosFechaCreacion)
+        'AutomatismosCobrosPagos
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesAutCobPagCuentaCaja", cAutCobPagCuentaCaja)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesAutCobPagCuentaBanco", cAutCobPagCuentaBanco)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesAutCobPagMostrarVentanaIntermedia", cAutCobPagMostrarVentanaIntermedia)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesAutCobPagConceptoPredefCliPro", cAutCobPagUsarConceptoPredefFichaCliPro)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesAutCobPagUsarConceptoAsientoGen", cAutCobPagUsarConceptoAsientoGen)
+        'ProcesosEnlazados
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesProcesosActivarLibroRepercutido", cProcesosActivarLibroRepercutido)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesProcesosActivarLibroSoportado", cProcesosActivarLibroSoportado)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesProcesosAutomatizacionNumFac", cProcesosAutomatizacionNumFac)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesProcesosEfectosCobrarIntAsi", cProcesosActivarLibroEfeCob)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesProcesosEfectosPagarIntAsi", cProcesosActivarLibroEfePag)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesProcesosActivarLibroInventario", cProcesosActivarLibroInventario)
+        'GestionDocumental
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesGestionDoc", cGestDocUtilizar)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesGestDocEscaner", cGestDocEscaner)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesGestDocMostrarVentanaEscaner", cGestDocMostrarVentanaEscaner)
+        'Atajos
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesAtajoPosicionarFecha" & Sesion.Usuario.cCodigo, cAtajoPosicionarFecha)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesAtajoPosicionarAsiento" & Sesion.Usuario.cCodigo, cAtajoPosicionarAsiento)
+        prc_AñadirConfiguracion(coleccion, "EntradaApuntesAtajoCrearNuevo" & Sesion.Usuario.cCodigo, cAtajoCrearNuevo)
+
         'Siempre grabamos
         Mantenimiento.prc_GrabarConfiguraciones(coleccionC, E_Fich)
         Mantenimiento.prc_GrabarConfiguraciones(coleccionD, E_Fich)
         Return Mantenimiento.prc_GrabarConfiguraciones(coleccion, E_Fich)
 
     End Function
+    ''' <summary>
+    ''' Adds one setting to Tabla as the F_CFG record prc_LeerConfiguraciones reads back: a text in
+    ''' TEXCFG, anything else as a number in NUMCFG with TIPCFG 0.
+    ''' </summary>
+    Private Sub prc_AñadirConfiguracion(Tabla As Collection, Codigo As String, Valor As Object)
+        Dim Reg As New Collection
+        Reg.Add(Codigo, "CODCFG")
+        If TypeOf Valor Is String Then
+            Reg.Add(1, "TIPCFG")
+            Reg.Add(Valor, "TEXCFG")
+        Else
+            Reg.Add(0, "TIPCFG")
+            Reg.Add(CDbl(Valor), "NUMCFG")
+        End If
+        Tabla.Add(Reg)
+    End Sub
     ''' <summary>
     ''' Writes the single F_CFA record with the same column names prc_LeerDatos reads.
     ''' Collection.Add throws on a repeated key, so every column name must stay unique.

@@ -236,8 +236,8 @@ Partial Public Class MantenimientoAccess
 
     ''' <summary>
     ''' Drops every table whose second character is an underscore, except F_MI1 to F_MI4, then
-    ''' empties those four tables and deletes the database file. Returns True unless some step
-    ''' raises.
+    ''' empties those four tables, copies the database file as NombreAplicacion in its folder and
+    ''' deletes it. Returns True unless some step raises.
     ''' </summary>
     Public Shared Function fnc_CopiaModelosImpresion(ByVal Ubicacion As String, ByVal ModelosSobrantes As String(), ByVal NombreAplicacion As String) As Boolean
 
@@ -285,9 +285,12 @@ Partial Public Class MantenimientoAccess
             End If
 
             Dim DirectorioAplicaciones As String = IO.Path.GetDirectoryName(Ubicacion)
+            ' What is left is copied beside it under the application's name, with the same
+            ' extension, replacing an older copy.
+            FileCopy(Ubicacion, IO.Path.Combine(DirectorioAplicaciones, NombreAplicacion & IO.Path.GetExtension(Ubicacion)))
 
             ' The file is deleted only after all the statements above have run. If it cannot be
-            ' deleted, Kill raises and the function returns False.
+            ' copied or deleted, the function returns False.
             Kill(Ubicacion)
 
         Catch ex As Exception

@@ -105,6 +105,15 @@ Public Class DraraVelTests
     End Sub
 
     <Fact>
+    Public Sub BorrarBotonesDelToggleGroupPorPrefijo_DejaLosDeOtrosPadres()
+        Ribbon.fnc_NuevoBotonDinamicoToggleGroupEnPopUp(15021, 15020, "Ver1", "Uno")
+        Ribbon.fnc_NuevoBotonDinamicoEnGroup(15031, 15010, "Ver2", "Dos", "")
+        Assert.True(Ribbon.fnc_EliminarBotonesDinamicoToggleGroup(15020, "Ver"))
+        Assert.Null(Ribbon.OpcionMenu(15021).Objeto)
+        Assert.NotNull(Ribbon.OpcionMenu(15031).Objeto)
+    End Sub
+
+    <Fact>
     Public Sub OpcionDeOtroClienteEspecial_QuedaOculta()
         Assert.True(Ribbon.OpcionMenu(112).Objeto.Visible)
         Assert.False(Ribbon.OpcionMenu(113).Objeto.Visible)

@@ -96,8 +96,9 @@ Partial Public Class cl_Ribbon
 
         If TypeOf Miop.Objeto Is RibbonToggleGroup Then
             ' ToArray takes a snapshot so ListaID can be changed inside the loop. The prefix is
-            ' matched against every option in ListaID, and an empty prefix matches all of them.
-            Dim Lista() = ListaID.FindAll(Function(o) o.Nombre.StartsWith(ComienzoNombre)).ToArray
+            ' matched against the options of this group only, and an empty prefix matches all of
+            ' them.
+            Dim Lista() = ListaID.FindAll(Function(o) o.IDPadre = IDPadre AndAlso o.Nombre.StartsWith(ComienzoNombre)).ToArray
             If Lista.Length > 0 Then
                 ToggleGr = Miop.Objeto
                 For Each opMenu In Lista

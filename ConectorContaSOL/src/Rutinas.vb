@@ -93,19 +93,18 @@ Partial Public Module Rutinas
             E_Modelos = UbiArch & "Datos generales\Modelos.accdb"
         End If
 
+        ' The override comes before the sub-file entries, so they copy the verification path too.
+        If V_AplicacionLanzada = eAplicacionLanzada.Verificacion Then
+            E_Gene = "\\192.168.1.202\ALNOMEX-General\ALNOMEX - Atención al cliente\Verificacion\Datos\Verificacion.accdb"
+            E_Fich = "\\192.168.1.202\ALNOMEX-General\ALNOMEX - Atención al cliente\Verificacion\Datos\Verificacion.accdb"
+        End If
+
         'RUTINA PARA OBTENER LA RUTA DE LAS DIFERENTES BASES DE DATOS
 
         E_GeneFichInm = E_Gene
         E_GeneFichTip = E_Gene
         E_GeneFichCon = E_Gene
         E_GeneFichPla = E_Gene
-
-        ' The sub-file entries above already copied E_Gene, so this override changes only E_Gene
-        ' and E_Fich and leaves them on the normal path.
-        If V_AplicacionLanzada = eAplicacionLanzada.Verificacion Then
-            E_Gene = "\\192.168.1.202\ALNOMEX-General\ALNOMEX - Atención al cliente\Verificacion\Datos\Verificacion.accdb"
-            E_Fich = "\\192.168.1.202\ALNOMEX-General\ALNOMEX - Atención al cliente\Verificacion\Datos\Verificacion.accdb"
-        End If
 
     End Sub
 

@@ -73,4 +73,12 @@ Public Class ConectorTests
         Assert.Equal({"7"}, Programa.Filas("SELECT CODPRO FROM F_PRO"))
     End Sub
 
+    <Fact>
+    Public Sub TablaQueNoSePuedeLeer_ElErrorNombraLaTabla()
+        Dim Programa = Preparado("DROP TABLE F_CLI")
+        Programa.Escribir("CLI.TXT", "C001;1;1;Pérez SL")
+        Programa.Ejecutar()
+        Assert.Contains("F_CLI", Programa.Leer("ERRORES.TXT"))
+    End Sub
+
 End Class

@@ -239,9 +239,8 @@ Partial Public Class MantenimientoAccess
         Catch ex As Exception
             Dim BUCLEERRORES As Boolean = True
             Debug.Print("fnc_CargarDatos" & vbNewLine & ex.Message)
-            ' Errors return the empty or partly filled table, so callers cannot tell a failure
-            ' from an empty result.
-            Return MiTabla
+            ' The error goes to the caller, so a failed query is not taken for one with no rows.
+            Throw
         Finally
             fnc_CierraConexion(False)
             MantenerConexion = False

@@ -421,7 +421,7 @@ Public Class MantenimientoAccessMDB
     Catch ex As InvalidOperationException
       Return fnc_CargarDatos(SentenciaSql, Ubicacion)
     Catch ex As Exception
-      Return TablaDev
+      Throw
     Finally
       fnc_CierraConexion()
       MantenerConexion = False

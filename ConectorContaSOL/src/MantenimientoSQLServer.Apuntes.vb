@@ -1,4 +1,4 @@
-Imports System.Data.SqlClient
+﻿Imports System.Data.SqlClient
 Partial Public Class MantenimientoSQLServer
 
 
@@ -671,8 +671,8 @@ Err_Rtn:
             If EnTransaccion Then Comando.Transaction = ActualTransaccion
             Adaptador = New SqlClient.SqlDataAdapter(Comando)
 
-            ' On any error other than a first InvalidOperationException the same table is returned,
-            ' possibly empty.
+            ' Any error other than a first InvalidOperationException goes to the caller, so a
+            ' failed query is not taken for one with no rows.
             Adaptador.Fill(Resultado)
 
             fnc_CargarDatos = Resultado
@@ -681,7 +681,7 @@ Err_Rtn:
             fnc_CargarDatos = fnc_Reintento(Reintentando, Function() fnc_CargarDatos(SentenciaSql, Ubicacion))
             Exit Function
         Catch ex As Exception
-            fnc_CargarDatos = Resultado
+            Throw
         Finally
             fnc_CierraConexion(False)
             MantenerConexion = False

@@ -1100,7 +1100,7 @@ Public Class Clase_ConectorContaSOL
                     ' period value counts as 0.
                     R_FilaSaldo.Item(V_ColumnaP) = V_SaldoP + (R_Apu("IMPAPU") * V_Signo)
                     V_ColumnaE = R_TablaSaldos.Columns.IndexOf("E" & R_Apu("D-HAPU") & V_Periodo & "SAL")
-                    V_SaldoE = IIf(IsDBNull(R_FilaSaldo.Item(R_TablaSaldos.Columns.IndexOf("E" & R_Apu("D-HAPU") & V_Periodo & "SAL"))) = True, 0, R_FilaSaldo.Item(R_TablaSaldos.Columns.IndexOf("E" & R_Apu("D-HAPU") & V_Periodo & "SAL")))
+                    V_SaldoE = IIf(IsDBNull(R_FilaSaldo.Item(V_ColumnaE)), 0, R_FilaSaldo.Item(V_ColumnaE))
                     R_FilaSaldo.Item(V_ColumnaE) = V_SaldoE + (R_Apu("IMEAPU") * V_Signo)
                     If V_SALISN = True Then R_TablaSaldos.Rows.Add(R_FilaSaldo)
 

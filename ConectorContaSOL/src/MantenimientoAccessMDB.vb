@@ -420,8 +420,6 @@ Public Class MantenimientoAccessMDB
       Return TablaDev
     Catch ex As InvalidOperationException
       Return fnc_CargarDatos(SentenciaSql, Ubicacion)
-    Catch ex As Exception
-      Throw
     Finally
       fnc_CierraConexion()
       MantenerConexion = False

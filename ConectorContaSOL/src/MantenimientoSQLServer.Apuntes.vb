@@ -1,4 +1,4 @@
-﻿Imports System.Data.SqlClient
+Imports System.Data.SqlClient
 Partial Public Class MantenimientoSQLServer
 
 
@@ -680,8 +680,6 @@ Err_Rtn:
         Catch ex As System.InvalidOperationException When Not Reintentando
             fnc_CargarDatos = fnc_Reintento(Reintentando, Function() fnc_CargarDatos(SentenciaSql, Ubicacion))
             Exit Function
-        Catch ex As Exception
-            Throw
         Finally
             fnc_CierraConexion(False)
             MantenerConexion = False
